@@ -1,0 +1,57 @@
+Partial Class AppSettingsTree
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents scSettings As System.Windows.Forms.SplitContainer
+    Friend WithEvents tvSettings As System.Windows.Forms.TreeView
+    Friend WithEvents btnExit As System.Windows.Forms.Button
+    Friend WithEvents btnSave As System.Windows.Forms.Button
+    Friend WithEvents lblStatus As System.Windows.Forms.Label
+    Friend WithEvents panEntity As System.Windows.Forms.Panel
+    Friend WithEvents panSharedFolder As System.Windows.Forms.Panel
+    Friend WithEvents btnBrowseSharedFolder As System.Windows.Forms.Button
+    Friend WithEvents txtSharedFolder As System.Windows.Forms.TextBox
+    Friend WithEvents lblSharedFolder As System.Windows.Forms.Label
+    Friend WithEvents btnEntityDelete As System.Windows.Forms.Button
+    Friend WithEvents btnEntityAddUpdate As System.Windows.Forms.Button
+    Friend WithEvents lbEntity As System.Windows.Forms.ListBox
+    Friend WithEvents cmbEntityQBFile As System.Windows.Forms.ComboBox
+    Friend WithEvents txtEntityName As System.Windows.Forms.TextBox
+    Friend WithEvents lblEntityQBFile As System.Windows.Forms.Label
+    Friend WithEvents lblEntityName As System.Windows.Forms.Label
+    Friend WithEvents dtReceiptLastProcessed As System.Windows.Forms.DateTimePicker
+    Friend WithEvents lblReceiptLastProcessed As System.Windows.Forms.Label
+    Friend WithEvents btnEntityClear As System.Windows.Forms.Button
+    Friend WithEvents lblEntityID As System.Windows.Forms.Label
+    Friend WithEvents cmbSalesRecCustomer As System.Windows.Forms.ComboBox
+    Friend WithEvents lblSalesRecCustomer As System.Windows.Forms.Label
+    Friend WithEvents cmbSubtotalItem As System.Windows.Forms.ComboBox
+    Friend WithEvents lblSubtotalItem As System.Windows.Forms.Label
+    Friend WithEvents txtLogRetention As System.Windows.Forms.TextBox
+    Friend WithEvents lblLogRetention As System.Windows.Forms.Label
+    Friend WithEvents lblQBFileStatus As System.Windows.Forms.Label
+    Friend WithEvents dtBillLastProcessed As System.Windows.Forms.DateTimePicker
+    Friend WithEvents lblBillLastProcessed As System.Windows.Forms.Label
+    Friend WithEvents gbBills As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbBillAPAccount As System.Windows.Forms.ComboBox
+    Friend WithEvents lblBillAPAccount As System.Windows.Forms.Label
+    Friend WithEvents gbSalesReceipts As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbBillExciseCOGSAccount As System.Windows.Forms.ComboBox
+    Friend WithEvents lblExciseCOGSAccount As System.Windows.Forms.Label
+    Friend WithEvents gbCashDrop As System.Windows.Forms.GroupBox
+    Friend WithEvents lblDropLastProcessed As System.Windows.Forms.Label
+    Friend WithEvents dtDropLastProcessed As System.Windows.Forms.DateTimePicker
+    Friend WithEvents cmbQBClass As System.Windows.Forms.ComboBox
+    Friend WithEvents lblQBClass As System.Windows.Forms.Label
+    Friend WithEvents lblDropXref As System.Windows.Forms.Label
+    Friend WithEvents dgvDropXref As System.Windows.Forms.DataGridView
+    Friend WithEvents tcEntity As TabControl
+    Friend WithEvents tcEntitySalesReceipts As TabPage
+    Friend WithEvents tcEntityBills As TabPage
+    Friend WithEvents tcEntityCashDrop As TabPage
+    Friend WithEvents lblDropClearingAccount As Label
+    Friend WithEvents tcEntityInvAdjust As TabPage
+    Friend WithEvents cbInvAdjust As GroupBox
+    Friend WithEvents lblInvAdjustXref As Label
+    Friend WithEvents dgvInvAdjustXref As DataGridView
+    Friend WithEvents lblInvAdjustProcessed As Label
+End Class

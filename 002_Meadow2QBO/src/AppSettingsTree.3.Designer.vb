@@ -1,0 +1,51 @@
+Partial Class AppSettingsTree
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents dtInvAdjustProcessed As System.Windows.Forms.DateTimePicker
+    Friend WithEvents lblBillCreditLastProcessed As System.Windows.Forms.Label
+    Friend WithEvents dtBillCreditLastProcessed As System.Windows.Forms.DateTimePicker
+    Friend WithEvents cmbTotalSalesOffestItem As System.Windows.Forms.ComboBox
+    Friend WithEvents lblTotalSalesOffsetItem As System.Windows.Forms.Label
+    Friend WithEvents lblExciseInCOGS As System.Windows.Forms.Label
+    Friend WithEvents cbExciseInCOGS As System.Windows.Forms.CheckBox
+    Friend WithEvents lblShowDiscount As System.Windows.Forms.Label
+    Friend WithEvents cbShowDiscount As System.Windows.Forms.CheckBox
+    Friend WithEvents cmbDiscountItem As System.Windows.Forms.ComboBox
+    Friend WithEvents lblDiscountItem As System.Windows.Forms.Label
+    Friend WithEvents cmbReturnItem As System.Windows.Forms.ComboBox
+    Friend WithEvents lblReturnItem As System.Windows.Forms.Label
+    Friend WithEvents lblShowReturns As System.Windows.Forms.Label
+    Friend WithEvents cbShowReturn As System.Windows.Forms.CheckBox
+    Friend WithEvents PanQBFiles As System.Windows.Forms.Panel
+    Friend WithEvents TxtRefreshToken As System.Windows.Forms.TextBox
+    Friend WithEvents TxtAuthTicket As System.Windows.Forms.TextBox
+    Friend WithEvents btnDelete As System.Windows.Forms.Button
+    Friend WithEvents btnQBOnLine As System.Windows.Forms.Button
+    Friend WithEvents cbInactive As System.Windows.Forms.CheckBox
+    Friend WithEvents lblQBVersion As System.Windows.Forms.Label
+    Friend WithEvents txtQBVersion As System.Windows.Forms.TextBox
+    Friend WithEvents lblQBPathOrRealm As System.Windows.Forms.Label
+    Friend WithEvents txtQBPathOrRealm As System.Windows.Forms.TextBox
+    Friend WithEvents btnSaveQBFiles As System.Windows.Forms.Button
+    Friend WithEvents lblQBCompanyFile As System.Windows.Forms.Label
+    Friend WithEvents txtQBCompanyName As System.Windows.Forms.TextBox
+    Friend WithEvents lbQBFiles As System.Windows.Forms.ListBox
+    Friend WithEvents lnkMapTaxes As System.Windows.Forms.LinkLabel
+    Friend WithEvents lnkMapPayments As System.Windows.Forms.LinkLabel
+    Friend WithEvents cmbFeesItem As System.Windows.Forms.ComboBox
+    Friend WithEvents lblFeesItem As System.Windows.Forms.Label
+    Friend WithEvents cmbAdjustmentItem As System.Windows.Forms.ComboBox
+    Friend WithEvents lblAdjustmentItem As System.Windows.Forms.Label
+    Friend WithEvents cmbCreditItem As System.Windows.Forms.ComboBox
+    Friend WithEvents lblCreditItem As System.Windows.Forms.Label
+    Friend WithEvents cmbLoyaltyItem As System.Windows.Forms.ComboBox
+    Friend WithEvents lblLoyaltyItem As System.Windows.Forms.Label
+    Friend WithEvents lblSummarySalesCOGS As System.Windows.Forms.Label
+    Friend WithEvents cbDetailSalesCOGS As System.Windows.Forms.CheckBox
+    Friend WithEvents txtMeadowID As System.Windows.Forms.TextBox
+    Friend WithEvents lblMeadowID As System.Windows.Forms.Label
+    Friend WithEvents cmbCOGSAccount As System.Windows.Forms.ComboBox
+    Friend WithEvents lblInvAdjustCOGSAccount As System.Windows.Forms.Label
+    Friend WithEvents cmbInvAssetAccount As System.Windows.Forms.ComboBox
+    Friend WithEvents lblInvAssetAccount As System.Windows.Forms.Label
+End Class
