@@ -2,8 +2,6 @@ Imports System.IO
 Partial Public Class AppSettingsTree
     Inherits System.Windows.Forms.Form
 
-    Private qbClassList As List(Of Intuit.Ipp.Data.Class)
-
     ''' <summary>
     ''' Puts the form back to a blank, unsaved profile. Every control is reset while initializing is
     ''' True, so anything that checks the flag sees only the finished state. The flag is cleared

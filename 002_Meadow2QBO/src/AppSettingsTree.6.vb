@@ -387,7 +387,7 @@ Partial Public Class AppSettingsTree
                 End If
             End If
 
-            AppMethodHelper.ActiveQBORealmID = currentEntity.EntityName
+            AppMethodHelper.ActiveQBORealmID = currentEntity.QBRealmID
         End If
     End Sub
 

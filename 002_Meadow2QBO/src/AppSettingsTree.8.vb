@@ -54,7 +54,7 @@ Partial Public Class AppSettingsTree
             Me.departmentLabel = ""
             Try
                 ' Every load block below starts from a fresh ticket and resolves the realm again
-                ' from the selected company name. The helper created here is reused by all of
+                ' from the selected QuickBooks file's realm. The helper created here is reused by all of
                 ' them.
                 _authTicketInfo = New QBOnlineHelper.QBOnlineHelper.AuthTicketInfo
                 _qBOnlineHelper = New QBOnlineHelper.QBOnlineHelper(qboConnection.ClientID, qboConnection.ClientSecret, qboConnection.RedirectURL, qboEnvironment, qboConnection.QueryBaseURL, "", "")
@@ -63,9 +63,9 @@ Partial Public Class AppSettingsTree
                 Dim qboFileInfoList = appSettings.QBOFileInfoList
                 ' This LINQ query is deferred, so Count and each Single call run the filter over
                 ' qboFileInfoList again. A realm is used only when exactly one saved file has the
-                ' selected company name. Zero or duplicate names leave realmId empty and skip the
+                ' selected realm. Zero or duplicate realms leave realmId empty and skip the
                 ' query below.
-                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBCompanyname = selectedQBFile)
+                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBPathOrRealm = selectedQBFile)
 
                 If qboFileInfoRealm.Count = 1 Then
                     _authTicketInfo.realmId = qboFileInfoRealm.Single.QBPathOrRealm
@@ -125,7 +125,7 @@ Partial Public Class AppSettingsTree
 
                 Dim selectedQBFile As String = Me.cmbEntityQBFile.SelectedValue
                 Dim qboFileInfoList = appSettings.QBOFileInfoList
-                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBCompanyname = selectedQBFile)
+                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBPathOrRealm = selectedQBFile)
 
                 If qboFileInfoRealm.Count = 1 Then
                     _authTicketInfo.realmId = qboFileInfoRealm.Single.QBPathOrRealm
@@ -203,7 +203,7 @@ Partial Public Class AppSettingsTree
 
                 Dim selectedQBFile As String = Me.cmbEntityQBFile.SelectedValue
                 Dim qboFileInfoList = appSettings.QBOFileInfoList
-                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBCompanyname = selectedQBFile)
+                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBPathOrRealm = selectedQBFile)
 
                 If qboFileInfoRealm.Count = 1 Then
                     _authTicketInfo.realmId = qboFileInfoRealm.Single.QBPathOrRealm
@@ -252,7 +252,7 @@ Partial Public Class AppSettingsTree
 
                 Dim selectedQBFile As String = Me.cmbEntityQBFile.SelectedValue
                 Dim qboFileInfoList = appSettings.QBOFileInfoList
-                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBCompanyname = selectedQBFile)
+                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBPathOrRealm = selectedQBFile)
 
                 If qboFileInfoRealm.Count = 1 Then
                     _authTicketInfo.realmId = qboFileInfoRealm.Single.QBPathOrRealm
@@ -298,7 +298,7 @@ Partial Public Class AppSettingsTree
 
                 Dim selectedQBFile As String = Me.cmbEntityQBFile.SelectedValue
                 Dim qboFileInfoList = appSettings.QBOFileInfoList
-                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBCompanyname = selectedQBFile)
+                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBPathOrRealm = selectedQBFile)
 
                 If qboFileInfoRealm.Count = 1 Then
                     _authTicketInfo.realmId = qboFileInfoRealm.Single.QBPathOrRealm
@@ -327,7 +327,7 @@ Partial Public Class AppSettingsTree
 
                 Dim selectedQBFile As String = Me.cmbEntityQBFile.SelectedValue
                 Dim qboFileInfoList = appSettings.QBOFileInfoList
-                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBCompanyname = selectedQBFile)
+                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBPathOrRealm = selectedQBFile)
 
                 If qboFileInfoRealm.Count = 1 Then
                     _authTicketInfo.realmId = qboFileInfoRealm.Single.QBPathOrRealm
@@ -359,7 +359,7 @@ Partial Public Class AppSettingsTree
 
                 Dim selectedQBFile As String = Me.cmbEntityQBFile.SelectedValue
                 Dim qboFileInfoList = appSettings.QBOFileInfoList
-                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBCompanyname = selectedQBFile)
+                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBPathOrRealm = selectedQBFile)
 
                 If qboFileInfoRealm.Count = 1 Then
                     _authTicketInfo.realmId = qboFileInfoRealm.Single.QBPathOrRealm
@@ -387,7 +387,7 @@ Partial Public Class AppSettingsTree
 
                 Dim selectedQBFile As String = Me.cmbEntityQBFile.SelectedValue
                 Dim qboFileInfoList = appSettings.QBOFileInfoList
-                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBCompanyname = selectedQBFile)
+                Dim qboFileInfoRealm = (From x As QBFileInfo In qboFileInfoList Where x.QBPathOrRealm = selectedQBFile)
 
                 If qboFileInfoRealm.Count = 1 Then
                     _authTicketInfo.realmId = qboFileInfoRealm.Single.QBPathOrRealm

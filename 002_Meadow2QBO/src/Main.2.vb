@@ -313,7 +313,7 @@ Partial Public Class Main
 
         Dim qboFileSelect =
                 From x As QBFileInfo In qboFileInfoList _
-                Where x.RealmID = entitySelectQBO
+                Where x.QBPathOrRealm = entitySelectQBO
         ' When there is no single matching realm, nothing is saved and only the screen is reset.
         If qboFileSelect.Count = 1 Then
             Try
@@ -563,7 +563,7 @@ Partial Public Class Main
             ' Anything other than exactly one match shows an error and hides Disconnect.
             Dim qboFileSelect =
                     From x As QBFileInfo In appSettings.QBOFileInfoList _
-                    Where x.FullFileName = entitySelectQBO.CompanyName
+                    Where x.QBPathOrRealm = entitySelectQBO.QBRealmID
             If qboFileSelect.Count = 1 Then
                 Dim qboFile As QBFileInfo = qboFileSelect.Single
                 lblStatus.Text = ""

@@ -83,4 +83,133 @@ Partial Public Class Main
 
     End Function
 
+    ''' <summary>
+    ''' Posts meadowData.POList to the entity's company as bills, one day at a time from
+    ''' nextBillProcessDate to lastBillProcessDate. The vendor comes through the vendor map when it is
+    ''' on, else through AdjustVendorName, and is added from the purchase order when the company lacks
+    ''' it. Each purchase order line goes to its product type's inventory asset account. Once every
+    ''' bill of a day is added, BillLastProcessed moves to that day and the settings file is saved.
+    ''' </summary>
+    Private Async Function ProcessBills(ByVal nextBillProcessDate As Date, ByVal lastBillProcessDate As Date) As Task
+        Dim billDate As Date = nextBillProcessDate.Date
+        Dim allBillsCreated As Boolean = True
+        Dim someBillsCreated As Boolean = False
+        Dim vendorList As New List(Of Vendor)
+
+        Try
+            CommonMethod.LogEntry(logFile, "-- Bill Processing is started --", False)
+            lblQBFileStatus.ForeColor = Color.Red
+            lblQBFileStatus.Text = "Connecting to " & entity.EntityName
+            lblQBFileStatus.Refresh()
+            _qBOnlineHelper = New QBOnlineHelper.QBOnlineHelper(qboConnection.ClientID, qboConnection.ClientSecret, qboConnection.RedirectURL,
+                                                                qboEnvironment, qboConnection.QueryBaseURL, "", "")
+            qboFileInfoList = appSettings.QBOFileInfoList
+            Dim FIL = From x In qboFileInfoList Where x.QBPathOrRealm = entity.QBRealmID
+            QBORealmID = ""
+            If FIL.Count = 1 Then
+                _authTicketInfo = New QBOnlineHelper.QBOnlineHelper.AuthTicketInfo With {.realmId = FIL.Single.QBPathOrRealm,
+                    .refreshToken = FIL.Single.RefreshToken, .authTicket = FIL.Single.AuthTicket}
+                Await ConnectToQBO(qboFileInfoList, FIL)
+            End If
+            If String.IsNullOrEmpty(QBORealmID) Then
+                CommonMethod.LogEntry(logFile, "Not connected to QuickBooks. " & entity.EntityName & " Bills are not added.", True)
+                Exit Function
+            End If
+            ActiveQBORealmID = entity.QBRealmID
+            lblQBFileStatus.ForeColor = Color.Green
+            lblQBFileStatus.Text = FIL.Single.QBCompanyname
+            lblQBFileStatus.Refresh()
+
+            'Class tracking, per transaction or per line, needs a class on the entity
+            companyPreferences = _qBOnlineHelper.GetQBOCompanyPreferences(_authTicketInfo)
+            classTrackingEnabled = Not String.IsNullOrEmpty(entity.QBClassID) AndAlso companyPreferences IsNot Nothing AndAlso
+                companyPreferences.AccountingInfoPrefs IsNot Nothing AndAlso
+                (companyPreferences.AccountingInfoPrefs.ClassTrackingPerTxn OrElse companyPreferences.AccountingInfoPrefs.ClassTrackingPerTxnLine)
+
+            Do While billDate <= lastBillProcessDate.Date
+                lblStatus.Text = "Processing " & entity.EntityName & " Bills for " & billDate.ToShortDateString
+                lblStatus.Refresh()
+                Dim dayBillsCreated As Boolean = True
+                For Each po In meadowData.POList.Where(Function(x) x.BillDate = billDate)
+                    Dim validBillItems As Boolean = True
+                    Dim vendorName As String = AdjustVendorName(po.VendorName)
+                    If entity.BillUseVendorMap IsNot Nothing AndAlso entity.BillUseVendorMap Then
+                        Dim vendorMap = entity.VendorXref.Find(Function(x) x.MeadowValue.Trim.ToUpper = po.VendorName.Trim.ToUpper)
+                        If vendorMap IsNot Nothing Then
+                            vendorList = _qBOnlineHelper.GetList(Of Vendor)("SELECT * FROM Vendor WHERE Id = '" & vendorMap.QBListID & "'", _authTicketInfo, "")
+                            If vendorList.Count = 1 Then vendorName = vendorList(0).DisplayName
+                        End If
+                    End If
+                    vendorList = _qBOnlineHelper.GetList(Of Vendor)("SELECT * FROM Vendor WHERE DisplayName = '" & _qBOnlineHelper.EscapeText(vendorName) & "'", _authTicketInfo, "")
+                    Dim vendor As Vendor = If(vendorList.Count > 0, vendorList(0), AddVendor(_authTicketInfo, _qBOnlineHelper, vendorName, po.VendorRow))
+
+                    Dim bill As New Bill
+                    bill.VendorRef = New ReferenceType With {.Value = vendor.Id, .name = vendorName}
+                    If Not String.IsNullOrEmpty(entity.QBBillAPAccountID) Then bill.APAccountRef = New ReferenceType With {.Value = entity.QBBillAPAccountID}
+                    bill.DocNumber = If(entity.BillMeadowIDRefNum IsNot Nothing AndAlso entity.BillMeadowIDRefNum, po.PurchaseOrderID, po.ExternalInvoiceNumber)
+                    bill.TxnDate = billDate
+                    bill.TxnDateSpecified = True
+
+                    'A bill with the same reference for the vendor on the day is not added again
+                    Dim existingBills = _qBOnlineHelper.GetList(Of Bill)("SELECT * FROM Bill WHERE DocNumber = '" & _qBOnlineHelper.EscapeText(bill.DocNumber) & "' AND TxnDate = '" & billDate.ToString("yyyy-MM-dd") & "'", _authTicketInfo, "")
+                    If existingBills.Exists(Function(x) x.VendorRef IsNot Nothing AndAlso x.VendorRef.Value = vendor.Id) Then
+                        CommonMethod.LogEntry(logFile, "Bill Ref " & bill.DocNumber & " for Vendor " & vendorName & " already exists for " & billDate.ToShortDateString & ". New Bill is not added.", False)
+                        Continue For
+                    End If
+
+                    Dim billLines As New List(Of Line)
+                    Dim lineExciseTaxAmount As Decimal = 0
+                    For Each poLine In po.Lines
+                        Dim productMap = entity.ProductXref.Find(Function(p) p.MeadowValue = poLine.ProductType)
+                        If productMap Is Nothing OrElse String.IsNullOrEmpty(productMap.QBInventoryAssetListID) Then
+                            CommonMethod.LogEntry(logFile, "Product Type '" & poLine.ProductType & "' has no QuickBooks Inventory Asset account. Bill Ref " & bill.DocNumber & " is not added", True)
+                            CommonMethod.LogEntry(logErrorFile, "Product Type '" & poLine.ProductType & "' has no QuickBooks Inventory Asset account. Bill Ref " & bill.DocNumber & " is not added", True)
+                            validBillItems = False
+                            Exit For
+                        End If
+                        lineExciseTaxAmount += poLine.Excise
+                        Dim lineAmount = poLine.Cost
+                        If entity.ExciseInCOGS IsNot Nothing AndAlso entity.ExciseInCOGS Then lineAmount += poLine.Excise
+                        If lineAmount = 0 Then Continue For
+                        Dim lineDetail As New AccountBasedExpenseLineDetail With {.AccountRef = New ReferenceType With {.Value = productMap.QBInventoryAssetListID}}
+                        If classTrackingEnabled Then lineDetail.ClassRef = New ReferenceType With {.Value = entity.QBClassID}
+                        billLines.Add(New Line With {.DetailType = LineDetailTypeEnum.AccountBasedExpenseLineDetail, .DetailTypeSpecified = True,
+                            .Amount = lineAmount, .AmountSpecified = True, .Description = "Meadow " & poLine.ProductType, .AnyIntuitObject = lineDetail})
+                    Next
+                    If validBillItems Then
+                        AddBillToQB(billDate, bill, billLines, Nothing, vendorList, validBillItems, dayBillsCreated, someBillsCreated,
+                                    lineExciseTaxAmount, po.TotalExcise, po.ShipHandle, _authTicketInfo, _qBOnlineHelper)
+                    Else
+                        dayBillsCreated = False
+                    End If
+                Next
+
+                ' As for receipts, one failed day stops the saved date for the rest of the run, and a
+                ' single chosen day never moves it.
+                allBillsCreated = allBillsCreated And dayBillsCreated
+                If allBillsCreated And (Not dtBills.Checked Or Not dtBills.Visible) Then
+                    Dim tmpEntities = From x In appSettings.MeadowEntitySettings Where x.Id = entity.Id
+                    If tmpEntities.Count = 1 Then
+                        tmpEntities.Single.BillLastProcessed = billDate
+                        strXMLAppSettingsFullFileName = System.IO.Path.Combine(My.Settings.CommonDataFolder, My.Application.Info.ProductName & ".XML")
+                        Try
+                            appSettings.Save(strXMLAppSettingsFullFileName)
+                            appSettings = New AppClassHelper.AppSettings(My.Settings.CommonDataFolder)
+                            CommonMethod.LogEntry(logFile, "Last Bills Processed Date is updated to " & billDate.ToShortDateString, False)
+                        Catch ex As Exception
+                            CommonMethod.LogEntry(logErrorFile, "Exception while updating Last Process Date: " & ex.Message, True)
+                            If Not hideGUI Then MessageBox.Show("Error saving the updated Settings data", "Settings File Save Error", MessageBoxButtons.OK)
+                        End Try
+                    End If
+                End If
+                billDate = billDate.AddDays(1)
+            Loop
+            CommonMethod.LogEntry(logFile, entity.EntityName & " Bill processing completed.", False)
+        Catch ex As Exception
+            CommonMethod.LogEntry(logErrorFile, "Exception while processing Bills: " & ex.Message, True)
+            If Not hideGUI Then MessageBox.Show("Error processing Bills:" & vbLf & vbLf & ex.Message)
+        End Try
+
+    End Function
+
 End Class

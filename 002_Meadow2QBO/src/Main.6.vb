@@ -57,7 +57,7 @@ Partial Public Class Main
                 ' Connection settings are matched on QBEntityName equal to the location's
                 ' realm value. Anything other than exactly one match leaves the method
                 ' unconnected.
-                Dim FIL = From x In qboFileInfoList Where x.QBEntityName = selectedRealmID
+                Dim FIL = From x In qboFileInfoList Where x.QBPathOrRealm = selectedRealmID
                 If FIL.Count = 1 Then
                     _authTicketInfo.realmId = FIL.Single.QBPathOrRealm
                     _authTicketInfo.refreshToken = FIL.Single.RefreshToken
@@ -187,7 +187,7 @@ Partial Public Class Main
                         ' Tokens are re-read from the settings list and the connection is
                         ' remade before every day. The per-day steps only check
                         ' _authTicketInfo.realmId, not QBORealmID.
-                        FIL = From x In qboFileInfoList Where x.QBEntityName = selectedRealmID
+                        FIL = From x In qboFileInfoList Where x.QBPathOrRealm = selectedRealmID
                         If FIL.Count = 1 Then
                             _authTicketInfo.realmId = FIL.Single.QBPathOrRealm
                             _authTicketInfo.refreshToken = FIL.Single.RefreshToken
@@ -507,7 +507,7 @@ Partial Public Class Main
                                     ' looked up again by name. For Item grouping, the heading
                                     ' is appended first, for example "Flower" becomes "Flower
                                     ' Adult Use".
-                                    Dim txrefX = entity.ProductXref.Find(Function(p) p.MeadowProductType = SRec.ProductType)
+                                    Dim txrefX = entity.ProductXref.Find(Function(p) p.MeadowValue = SRec.ProductType)
                                     If Not txrefX Is Nothing Then
                                         prodListID = txrefX.QBItemListID
                                         plItemList = New List(Of Intuit.Ipp.Data.Item)
@@ -738,7 +738,7 @@ Partial Public Class Main
                                                     'Create the discount sales line to invoice
                                                     If entity.ShowDiscount IsNot Nothing AndAlso entity.ShowDiscount Then
                                                         recLineNumber += 1
-                                                        txLine = CreateTxnSalesItemLine(prodListID, Math.Round(-ordDisc.Amount, 2), refID.Value, recLineNumber, ordDisc.MeadowValue & " Discounts")
+                                                        txLine = CreateTxnSalesItemLine(prodListID, Math.Round(-ordDisc.Amount.GetValueOrDefault, 2), refID.Value, recLineNumber, ordDisc.MeadowValue & " Discounts")
                                                         linexes.Add(txLine)
                                                         netPayments += txLine.Amount
                                                     End If
@@ -870,7 +870,7 @@ Partial Public Class Main
                                                     ' Returns are posted as negative lines per heading
                                                     ' and, unlike discounts, count toward both
                                                     ' reportTotalSales and netPayments.
-                                                    txLine = CreateTxnSalesItemLine(prodListID, Math.Round(-ordDisc.Amount, 2), refID.Value, recLineNumber, ordDisc.MeadowValue & " Returns")
+                                                    txLine = CreateTxnSalesItemLine(prodListID, Math.Round(-ordDisc.Amount.GetValueOrDefault, 2), refID.Value, recLineNumber, ordDisc.MeadowValue & " Returns")
 
                                                     'Add conditional transaction sales item line
                                                     If txLine.Amount <> 0 Then linexes.Add(txLine)
@@ -885,7 +885,7 @@ Partial Public Class Main
                                         For Each Tx In paySummaries.Single.TaxList
                                             If Tx.Amount <> 0 Then
                                                 recLineNumber += 1
-                                                txLine = CreateTxnSalesItemLine(Tx.QBListID, Math.Round(Tx.Amount, 2), TxLineClassID, recLineNumber, Tx.MeadowValue)
+                                                txLine = CreateTxnSalesItemLine(Tx.QBListID, Math.Round(Tx.Amount.GetValueOrDefault, 2), TxLineClassID, recLineNumber, Tx.MeadowValue)
                                                 'Add conditional transaction sales item line
                                                 If txLine.Amount <> 0 Then linexes.Add(txLine)
                                                 reportTotalSales += txLine.Amount
@@ -1213,7 +1213,7 @@ Partial Public Class Main
                                                             ' Exactly one cross-reference per product type is
                                                             ' required. None, or more than one, is logged and
                                                             ' blocks the whole entry.
-                                                            Dim queryProdSpec = From x In entity.ProductXref Where x.MeadowProductType = SRec.ProductType
+                                                            Dim queryProdSpec = From x In entity.ProductXref Where x.MeadowValue = SRec.ProductType
                                                             If queryProdSpec.Count = 1 Then
                                                                 'record with one element
                                                                 Dim cogsAccount As String
@@ -1239,6 +1239,7 @@ Partial Public Class Main
                                                                     ' -25.00 is posted as 25.00.
                                                                     totalCOGS1 *= -1
                                                                     invAssetAccount = queryProdSpec.Single.QBCostOfGoodsSoldListID
+                                                                    cogsAccount = queryProdSpec.Single.QBInventoryAssetListID
 
                                                                     If Not String.IsNullOrEmpty(txLineTenderHead) Then
                                                                         If txLineTenderHead = "Medical Use" Then
@@ -1246,8 +1247,6 @@ Partial Public Class Main
                                                                         Else
                                                                             invAssetAccount = queryProdSpec.Single.QBCOGSAdultListID
                                                                         End If
-                                                                    Else
-                                                                        cogsAccount = queryProdSpec.Single.QBInventoryAssetListID
                                                                     End If
                                                                 End If
 
