@@ -153,8 +153,9 @@ Partial Public Class Main
         Dim cutoffDate As DateTime = dtCutoffDate.Value.Date
 
         ' The cutoff must be strictly before today. If today is the 5th, the latest allowed value
-        ' is the 4th.
-        If cutoffDate >= DateTime.Now.Date Then
+        ' is the 4th. Only a shown picker can be edited; Mono also validates hidden controls when
+        ' the form closes.
+        If dtCutoffDate.Visible AndAlso cutoffDate >= DateTime.Now.Date Then
             MessageBox.Show("The Cutoff Date cannot be the current date or a future date.", "Invalid Cutoff Date", _
                             MessageBoxButtons.OK)
             e.Cancel = True
@@ -559,7 +560,7 @@ Partial Public Class Main
         If entityList.Count = 1 Then
             Dim entitySelectQBO = CType(cmbSelectLocation.SelectedItem, MeadowEntity)
 
-            ' With a single entity, its QBO file is matched by FullFileName against CompanyName.
+            ' With a single entity, its QBO file is matched by its realm.
             ' Anything other than exactly one match shows an error and hides Disconnect.
             Dim qboFileSelect =
                     From x As QBFileInfo In appSettings.QBOFileInfoList _

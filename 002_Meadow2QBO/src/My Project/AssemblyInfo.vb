@@ -9,3 +9,4 @@ Imports System.Runtime.InteropServices
 <Assembly: ComVisible(False)>
 <Assembly: AssemblyVersion("1.3.0.0")>
 <Assembly: AssemblyFileVersion("1.3.0.0")>
+<Assembly: Runtime.CompilerServices.InternalsVisibleTo("Meadow2QBO.Tests")>
