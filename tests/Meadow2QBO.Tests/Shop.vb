@@ -9,8 +9,8 @@ Imports Meadow2QBO.AppClassHelper
 ''' </summary>
 Public Class Shop
 
-    Public ReadOnly Program As New BehindLicence
     Public ReadOnly Qbo As New QboStandIn
+    Public ReadOnly Program As New BehindLicence
     Public ReadOnly Meadow As New MeadowStandIn
     Public ReadOnly Entity As MeadowEntity
     Public ReadOnly Ids As New Dictionary(Of String, String)
@@ -104,6 +104,32 @@ Public Class Shop
 
     Public Shared Function SalesTax(amount As Decimal) As Object
         Return New With {.description = "Sales Tax", .rate = 8.5D, .type = "sales", .included = False, .amount = amount}
+    End Function
+
+    ''' <summary>
+    ''' Shows Main, lets the test set it up, clicks the named button and answers every message box OK
+    ''' until the run's last message.
+    ''' </summary>
+    Public Function Click(buttonName As String, lastMessage As String, Optional setUp As Action(Of MainBehindLicence) = Nothing) As Dialogs
+        Dim main = ShowMain()
+        setUp?.Invoke(main)
+        Dim dialogs As New Dialogs(Function(dialog, text) DialogResult.OK)
+        Dim button = CType(main.Controls.Find(buttonName, True).Single(), Button)
+        Assert.True(button.Enabled, buttonName & " is enabled")
+        button.PerformClick()
+        PumpUntil(Function() dialogs.MessageContaining(lastMessage) IsNot Nothing)
+        main.Close()
+        dialogs.Dispose()
+        Return dialogs
+    End Function
+
+    ''' <summary>A Meadow order return JSON object: one returned line and its tax, refunded on a payment type.</summary>
+    Public Shared Function OrderReturn(id As Integer, createdAt As Date, paymentType As String, refundTotal As Decimal, category As String,
+                                       refund As Decimal, restockedCost As Decimal, tax As Object, Optional isMedical As Boolean = False) As Object
+        Return New With {.id = id, .orderId = 1, .createdAt = createdAt.ToString("yyyy-MM-dd'T'HH:mm:ss'Z'"), .isMedical = isMedical,
+            .paymentTypeName = paymentType, .refundTotal = refundTotal, .creditsTotal = 0D, .loyaltyTotal = 0D,
+            .lineItems = {New With {.primaryCategory = New With {.id = 1, .name = category}, .refundAmount = refund, .restockedCost = restockedCost}},
+            .taxes = {tax}}
     End Function
 
 End Class
