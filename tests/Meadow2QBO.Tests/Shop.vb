@@ -61,13 +61,15 @@ Public Class Shop
         appSettings.LogFileRetention = 30
         appSettings.QBOFileInfoList.Add(New QBFileInfo With {.Id = Guid.NewGuid(), .QBCompanyname = "Green Leaf LLC", .QBPathOrRealm = Qbo.Realm,
                                                            .QBVersion = "QBO", .Active = True, .AuthTicket = "access", .RefreshToken = "refresh"})
-        appSettings.MeadowEntitySettings.Add(Entity)
         SaveSettings()
     End Sub
 
     Public Const SalesTaxKey As String = "Sales Tax-8.5-sales-False"
 
+    ''' <summary>Writes the settings file with the shop's entity as it now stands.</summary>
     Public Sub SaveSettings()
+        appSettings.MeadowEntitySettings.RemoveAll(Function(e) e.Id = Entity.Id)
+        appSettings.MeadowEntitySettings.Add(Entity)
         appSettings.Save(strXMLAppSettingsFullFileName)
         appSettings = New AppSettings(appFolder)
     End Sub
