@@ -32,8 +32,12 @@ Public NotInheritable Class Dialogs
                 Dim text = TryCast(dialog.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(dialog), String)
                 If text IsNot Nothing Then Messages.Add(text)
                 Shown.Add(dialog)
-                Dim result = answer(dialog, text)
-                If result <> DialogResult.None Then dialog.DialogResult = result
+                ' Answered from the message loop rather than inside the tick, so that dialogs the
+                ' answer opens in turn are answered too.
+                dialog.BeginInvoke(New Action(Sub()
+                                                  Dim result = answer(dialog, text)
+                                                  If result <> DialogResult.None Then dialog.DialogResult = result
+                                              End Sub))
             End If
         Next
     End Sub
@@ -42,8 +46,12 @@ Public NotInheritable Class Dialogs
         Return Messages.FirstOrDefault(Function(m) m.Contains(part))
     End Function
 
+    ''' <summary>Stops answering and disposes the dialogs seen here (closed modal forms stay undisposed).</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         timer.Dispose()
+        For Each dialog In Shown
+            dialog.Dispose()
+        Next
     End Sub
 
 End Class
