@@ -1,7 +1,8 @@
 // Stand-in for Intuit's sign-in service (Intuit.Ipp.OAuth2PlatformClient). No user signs in: the
 // authorization URL is the redirect URL itself, carrying a new code, the state and the realm of the
 // first company in the QuickBooks Online stand-in folder (environment variable QBO_STANDIN_DIR), as if
-// the user had signed in and picked that company. Code and refresh-token exchanges give new tokens.
+// the user had signed in and picked that company. Code and refresh-token exchanges give new tokens and,
+// like the calls to the service they stand for, complete asynchronously.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -42,13 +43,13 @@ namespace Intuit.Ipp.OAuth2PlatformClient
         public Task<TokenResponse> GetBearerTokenAsync(string code)
         {
             if (string.IsNullOrEmpty(code)) throw new System.Exception("invalid_grant: no authorization code");
-            return Task.FromResult(NewTokens());
+            return Task.Run(NewTokens);
         }
 
         public Task<TokenResponse> RefreshTokenAsync(string refreshToken)
         {
             if (string.IsNullOrWhiteSpace(refreshToken)) throw new System.Exception("Unauthorized: invalid_grant (no refresh token)");
-            return Task.FromResult(NewTokens());
+            return Task.Run(NewTokens);
         }
 
         private static TokenResponse NewTokens() =>

@@ -127,7 +127,7 @@ Public Class QBOnlineHelperTests
     Public Sub GetAuthTicketInfo_RefreshesSavedTokens()
         Dim ticket = qbo.Ticket()
 
-        Dim refreshed = qbo.Helper().getAuthTicketInfo(ticket).Result
+        Dim refreshed = Finish(Function() qbo.Helper().getAuthTicketInfo(ticket))
 
         Assert.Same(ticket, refreshed)
         Assert.Equal(qbo.Realm, refreshed.realmId)
@@ -137,7 +137,7 @@ Public Class QBOnlineHelperTests
 
     <Fact>
     Public Sub GetAuthTicketInfo_SignsInThroughTheBrowserWhenNothingIsSaved()
-        Dim signedIn = qbo.Helper().getAuthTicketInfo(New QBOnlineHelper.QBOnlineHelper.AuthTicketInfo).Result
+        Dim signedIn = Finish(Function() qbo.Helper().getAuthTicketInfo(New QBOnlineHelper.QBOnlineHelper.AuthTicketInfo))
 
         Assert.Equal(qbo.Realm, signedIn.realmId)
         Assert.False(String.IsNullOrEmpty(signedIn.authTicket))
@@ -148,7 +148,7 @@ Public Class QBOnlineHelperTests
     Public Sub GetAuthTicketInfo_SignsInAgainWhenTheRefreshIsUnauthorized()
         Dim ticket As New QBOnlineHelper.QBOnlineHelper.AuthTicketInfo With {.realmId = "old realm", .authTicket = "access", .refreshToken = " "}
 
-        Dim signedIn = qbo.Helper().getAuthTicketInfo(ticket).Result
+        Dim signedIn = Finish(Function() qbo.Helper().getAuthTicketInfo(ticket))
 
         Assert.Equal(qbo.Realm, signedIn.realmId)
         Assert.False(String.IsNullOrWhiteSpace(signedIn.refreshToken))

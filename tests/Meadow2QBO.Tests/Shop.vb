@@ -44,7 +44,7 @@ Public Class Shop
             .QBReceiptCustomerItemID = Ids("Customer"), .QBFeesItemID = Ids("Fees"), .QBCreditItemID = Ids("Credit"),
             .QBAdjustmentItemID = Ids("Adjustment"), .QBLoyaltyItemID = Ids("Loyalty"), .QBTotalSalesOffsetItemID = Ids("Sales Tax Offset"),
             .QBDiscountItemID = Ids("Discount"), .QBReturnItemID = Ids("Returns"), .ShowDiscount = True, .ShowReturn = True,
-            .BreakoutAdultMedical = False, .DetailSalesCOGS = True, .ExciseInCOGS = False, .DebitRoundUp = False,
+            .BreakoutAdultMedical = False, .DetailSalesCOGS = True, .ExciseInCOGS = False, .DebitRoundUp = False, .DebitRoundUpInterval = 1,
             .QBBillAPAccountID = Ids("Accounts Payable"), .QBBillExciseCOGSAccountID = Ids("Excise COGS"), .QBBillShipHandleAccountID = Ids("Shipping"),
             .BillMeadowIDRefNum = True, .BillUseVendorMap = False,
             .ReceiptLastProcessed = Date.Today.AddDays(-3), .BillLastProcessed = Date.Today.AddDays(-3)}

@@ -69,6 +69,13 @@ Public Module Ui
         End While
     End Sub
 
+    ''' <summary>Waits for an asynchronous call, running the message loop meanwhile.</summary>
+    Public Function Finish(Of T)(start As Func(Of Task(Of T))) As T
+        Dim running = start()
+        PumpUntil(Function() running.IsCompleted)
+        Return running.Result
+    End Function
+
     ''' <summary>Calls a form's own (private) member by name.</summary>
     Public Function CallPrivate(target As Object, name As String, ParamArray args As Object()) As Object
         Dim type = target.GetType()
