@@ -13,6 +13,14 @@ Imports Microsoft.Win32
 Partial Public Class AppSettingsTree
     Inherits System.Windows.Forms.Form
 
+    ''' <summary>
+    ''' Closing validates only the controls the user can see and reach, as on Windows; Mono would
+    ''' validate every control, hidden ones included.
+    ''' </summary>
+    Public Overrides Function ValidateChildren() As Boolean
+        Return ValidateChildren(ValidationConstraints.Visible Or ValidationConstraints.Enabled Or ValidationConstraints.Selectable)
+    End Function
+
     Private Sub btnExit_Click(sender As Object, e As EventArgs) Handles btnExit.Click
         If dataChanged Then
             If MessageBox.Show("Do you want to exit without saving?", "Data Changed", MessageBoxButtons.YesNo) = DialogResult.Yes Then

@@ -94,6 +94,14 @@ Partial Public Class Main
         Close()
     End Sub
 
+    ''' <summary>
+    ''' Closing validates only the controls the user can see and reach, as on Windows; Mono would
+    ''' validate every control, hidden ones included.
+    ''' </summary>
+    Public Overrides Function ValidateChildren() As Boolean
+        Return ValidateChildren(ValidationConstraints.Visible Or ValidationConstraints.Enabled Or ValidationConstraints.Selectable)
+    End Function
+
     Private Sub Main_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         ' meadowData is Nothing until a processing button has run.
         If meadowData IsNot Nothing Then meadowData.Close()
@@ -153,9 +161,8 @@ Partial Public Class Main
         Dim cutoffDate As DateTime = dtCutoffDate.Value.Date
 
         ' The cutoff must be strictly before today. If today is the 5th, the latest allowed value
-        ' is the 4th. Only a shown picker can be edited; Mono also validates hidden controls when
-        ' the form closes.
-        If dtCutoffDate.Visible AndAlso cutoffDate >= DateTime.Now.Date Then
+        ' is the 4th.
+        If cutoffDate >= DateTime.Now.Date Then
             MessageBox.Show("The Cutoff Date cannot be the current date or a future date.", "Invalid Cutoff Date", _
                             MessageBoxButtons.OK)
             e.Cancel = True

@@ -35,8 +35,13 @@ Public NotInheritable Class Dialogs
                 ' Answered from the message loop rather than inside the tick, so that dialogs the
                 ' answer opens in turn are answered too.
                 dialog.BeginInvoke(New Action(Sub()
-                                                  Dim result = answer(dialog, text)
-                                                  If result <> DialogResult.None Then dialog.DialogResult = result
+                                                  Try
+                                                      Dim result = answer(dialog, text)
+                                                      If result <> DialogResult.None Then dialog.DialogResult = result
+                                                  Catch ex As Exception
+                                                      If Failure Is Nothing Then Failure = ex
+                                                      dialog.DialogResult = DialogResult.Abort
+                                                  End Try
                                               End Sub))
             End If
         Next
@@ -52,7 +57,11 @@ Public NotInheritable Class Dialogs
         For Each dialog In Shown
             dialog.Dispose()
         Next
+        If Failure IsNot Nothing Then Throw New Exception("Answering a dialog failed: " & Failure.Message, Failure)
     End Sub
+
+    ''' <summary>The first error raised while answering a dialog; that dialog is closed with Abort.</summary>
+    Public Failure As Exception
 
 End Class
 
