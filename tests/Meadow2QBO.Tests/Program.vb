@@ -11,6 +11,8 @@ Public Class BehindLicence
 
     Public Sub New()
         Directory.CreateDirectory(Folder)
+        ' As after Main_Load's settings upgrade.
+        Global.Meadow2QBO.My.MySettings.Default.SettingsVersion = GetType(Main).Assembly.GetName().Version.ToString()
         Global.Meadow2QBO.My.MySettings.Default.CommonDataFolder = Folder
         EstablishFoldersAndFiles()
         appSettings = New AppClassHelper.AppSettings(appFolder)
