@@ -25,6 +25,9 @@ Public Class SettingsTests
                                            Return If(text IsNot Nothing AndAlso answer IsNot Nothing, answer(text), DialogResult.OK)
                                        End If
                                        work(settings, dialogs)
+                                       ' Lets list loads the work started finish while their messages are still answered.
+                                       Dim settled = Date.Now.AddSeconds(1)
+                                       PumpUntil(Function() Date.Now > settled)
                                        If Not settings.IsDisposed Then settings.Close()
                                        Return DialogResult.None
                                    End Function)
@@ -107,6 +110,150 @@ Public Class SettingsTests
         Assert.Equal({"Alpine Store LLC", "Green Leaf LLC"}, saved.OrderBy(Function(n) n))
         Assert.Contains("Log Retention Days must be a positive integer.", dialogs.MessageContaining("Please correct the following validation issues:"))
         Assert.Equal({"Green Leaf LLC"}, afterRemove)
+    End Sub
+
+    <Fact>
+    Public Sub Entity_UpdateSavesTheChoices()
+        OpenSettings(Sub(settings, shown)
+                         PickEntity(settings)
+                         settings.cmbFeesItem.SelectedValue = shop.Ids("Credit")
+                         settings.btnEntityAddUpdate.PerformClick()
+                     End Sub)
+
+        Dim saved = shop.SavedEntity()
+        Assert.Equal(shop.Ids("Credit"), saved.QBFeesItemID)
+        Assert.False(saved.PartialEntityData)
+        Assert.Equal(2, saved.ProductXref.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Entity_MissingChoicesSaveAsPartial_AndRemoveTakesItOut()
+        Dim partialEntity As AppClassHelper.MeadowEntity = Nothing
+        Dim dialogs = OpenSettings(Sub(settings, shown)
+                                       PickEntity(settings)
+                                       settings.btnEntityClear.PerformClick()
+                                       settings.txtEntityName.Text = "A Second Shop"
+                                       settings.btnEntityAddUpdate.PerformClick()
+                                       partialEntity = New AppClassHelper.AppSettings(shop.Program.Folder).MeadowEntitySettings.Single(Function(e) e.EntityName = "A Second Shop")
+                                       settings.lbEntity.SelectedIndex = 0
+                                       settings.btnEntityDelete.PerformClick()
+                                       ShowPage(settings, "General")
+                                       settings.btnSave.PerformClick()
+                                   End Sub, Function(text) If(text.StartsWith("Do you want to save"), DialogResult.Yes, DialogResult.OK))
+
+        Assert.Contains("Meadow ID is required.", dialogs.MessageContaining("Do you want to save the changes with these validation issues"))
+        Assert.True(partialEntity.PartialEntityData)
+        Assert.Equal({"Green Leaf"}, New AppClassHelper.AppSettings(shop.Program.Folder).MeadowEntitySettings.Select(Function(e) e.EntityName))
+    End Sub
+
+    <Fact>
+    Public Sub Entity_TestConnectionReportsSuccessAndAWrongKey()
+        Dim dialogs = OpenSettings(Sub(settings, shown)
+                                       PickEntity(settings)
+                                       settings.btnTestAPIConnection.PerformClick()
+                                       settings.txtAPIClientKey.Text = "wrong-key"
+                                       settings.btnTestAPIConnection.PerformClick()
+                                   End Sub)
+
+        Assert.Equal("Connection to Meadow was successful.", dialogs.Messages(0))
+        Assert.StartsWith("Connection to Meadow failed.", dialogs.Messages(1))
+    End Sub
+
+    <Fact>
+    Public Sub Entity_VendorMapRejectsBlankAndDuplicateVendors()
+        Dim cancels As New List(Of Boolean)
+        Dim dialogs = OpenSettings(Sub(settings, shown)
+                                       PickEntity(settings)
+                                       settings.cbBillUseVendorMap.Checked = True
+                                       Dim grid = settings.dgvVendorXref
+                                       For Each vendor In {"NF Wholesale", "nf wholesale ", ""}
+                                           Dim row = grid.Rows(grid.Rows.Add())
+                                           row.Cells(0).Value = vendor
+                                           row.Cells(1).Value = shop.Ids("North Farm")
+                                       Next
+                                       For index = 1 To 2
+                                           Dim e As New DataGridViewCellCancelEventArgs(0, index)
+                                           CallPrivate(settings, "dgvVendorXref_RowValidating", grid, e)
+                                           cancels.Add(e.Cancel)
+                                       Next
+                                   End Sub)
+
+        Assert.Equal({True, True}, cancels)
+        Assert.Equal({"Meadow Vendor 'NF Wholesale' is already in the cross reference table.", "The Meadow Vendor cannot be blank"}, dialogs.Messages)
+    End Sub
+
+    ''' <summary>Opens a map form from the entity's Invoice/Payments tab through its link.</summary>
+    Private Shared Sub OpenMap(settings As AppSettingsTree, link As LinkLabel)
+        CallPrivate(settings, link.Name & "_LinkClicked", link, New LinkLabelLinkClickedEventArgs(link.Links(0)))
+    End Sub
+
+    <Fact>
+    Public Sub MapProducts_RefreshAddsNewCategories_AndTheChoicesAreSavedWithTheEntity()
+        shop.Meadow.Write("products", {New With {.id = 1, .name = "OG", .primaryCategory = New With {.id = 1, .name = "Flower"}},
+                                       New With {.id = 2, .name = "Pen", .primaryCategory = New With {.id = 3, .name = "Vape "}}})
+        Dim rows As String() = Nothing
+        OpenSettings(Sub(settings, shown)
+                                       PickEntity(settings)
+                                       OpenMap(settings, settings.lnkMapProducts)
+                                       settings.btnEntityAddUpdate.PerformClick()
+                                   End Sub,
+                                   otherForm:=Function(form)
+                                                  Dim map = CType(form, ProductItemMap)
+                                                  map.btnRefresh.PerformClick()
+                                                  rows = map.dgvProductMap.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToArray()
+                                                  Dim vape = map.dgvProductMap.Rows(2)
+                                                  For Each column In {"QB Item", "QB Inventory Asset", "QB Cost of Goods Sold"}
+                                                      vape.Cells(column).Value = shop.Ids(If(column = "QB Item", "Flower", If(column = "QB Inventory Asset", "Inventory Asset", "Cost of Goods Sold")))
+                                                  Next
+                                                  map.btnUpdate.PerformClick()
+                                                  Return DialogResult.None
+                                              End Function)
+
+        Assert.Equal({"Edible", "Flower", "Vape"}, rows.OrderBy(Function(r) r))
+        Assert.Equal(shop.Ids("Flower"), shop.SavedEntity().ProductXref.Single(Function(p) p.MeadowValue = "Vape").QBItemListID)
+    End Sub
+
+    <Fact>
+    Public Sub MapPayments_RefreshAddsTypesAndMissingPayment_AndZeroDaysAreRefused()
+        shop.Meadow.Write("orders", {Shop.Order(1, Date.Today.AddDays(-5).AddHours(19), payments:={Shop.Payment("Gift Card", 10D)}),
+                                     Shop.Order(2, Date.Today.AddDays(-5).AddHours(19), grandTotal:=5D)})
+        Dim rows As String() = Nothing
+        Dim dialogs = OpenSettings(Sub(settings, shown)
+                                       PickEntity(settings)
+                                       OpenMap(settings, settings.lnkMapPayments)
+                                   End Sub,
+                                   otherForm:=Function(form)
+                                                  Dim map = CType(form, PaymentItemMap)
+                                                  map.txtDaysForward.Text = "0"
+                                                  CallPrivate(map, "txtDaysForward_Validating", map.txtDaysForward, New ComponentModel.CancelEventArgs())
+                                                  map.txtDaysForward.Text = "30"
+                                                  map.btnRefresh.PerformClick()
+                                                  rows = map.dgvPaymentItemMap.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToArray()
+                                                  Return DialogResult.Cancel
+                                              End Function)
+
+        Assert.Equal({"Cash", "Debit", "Gift Card", "Missing Payment"}, rows.OrderBy(Function(r) r))
+        Assert.Equal({"The Days Back greater than 0"}, dialogs.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub MapTaxes_RefreshAddsTaxKeys_AndUnmappedRowsAskBeforeSaving()
+        shop.Meadow.Write("orders", {Shop.Order(1, Date.Today.AddDays(-5).AddHours(19), taxes:={Shop.SalesTax(1D), New With {.description = "Excise", .rate = 15D, .type = "excise", .included = True, .amount = 3D}})})
+        Dim dialogs = OpenSettings(Sub(settings, shown)
+                                       PickEntity(settings)
+                                       OpenMap(settings, settings.lnkMapTaxes)
+                                       settings.btnEntityAddUpdate.PerformClick()
+                                   End Sub,
+                                   answer:=Function(text) If(text.StartsWith("Not all items"), DialogResult.Yes, DialogResult.OK),
+                                   otherForm:=Function(form)
+                                                  Dim map = CType(form, TaxItemMap)
+                                                  map.btnRefresh.PerformClick()
+                                                  map.btnUpdate.PerformClick()
+                                                  Return DialogResult.None
+                                              End Function)
+
+        Assert.Contains("Not all items have a QB Tax Item Selected", dialogs.Messages(0))
+        Assert.Equal({"Excise-15.0-excise-True", Shop.SalesTaxKey}, shop.SavedEntity().TaxItemXref.Select(Function(t) t.MeadowValue).OrderBy(Function(k) k))
     End Sub
 
 End Class
