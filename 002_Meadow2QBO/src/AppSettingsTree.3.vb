@@ -452,6 +452,9 @@ Partial Public Class AppSettingsTree
         ' The listbox is unbound before rebinding so that the re-sorted list is picked up. Binding
         ' selects the first item, so the selection is cleared again afterward.
         lbQBFiles.DataSource = Nothing
+        ' After a removal the list's binding position can lie past its end; Mono selects that
+        ' position on rebinding, so the position is brought back into range first.
+        If qbFileInfoList IsNot Nothing Then CType(BindingContext(qbFileInfoList), CurrencyManager).Refresh()
         lbQBFiles.DataSource = qbFileInfoList
         lbQBFiles.DisplayMember = "QBCompanyname"
         lbQBFiles.ValueMember = "Id"

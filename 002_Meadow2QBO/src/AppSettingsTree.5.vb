@@ -345,6 +345,8 @@ Partial Public Class AppSettingsTree
     Private Sub ResetEntityListbox()
         initializing = True
         lbEntity.DataSource = Nothing
+        ' As for the QB Files list: the position is brought back into range before rebinding.
+        CType(BindingContext(entitySettingsList), CurrencyManager).Refresh()
         lbEntity.DataSource = entitySettingsList
         ' The display and value members are set again after each rebind.
         lbEntity.DisplayMember = "EntityName"

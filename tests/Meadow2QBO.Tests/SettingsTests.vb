@@ -85,7 +85,7 @@ Public Class SettingsTests
         StandIns.QboCompany.Create(shop.Qbo.Folder, second)
         Dim ctx = New Intuit.Ipp.Core.ServiceContext(second, Intuit.Ipp.Core.IntuitServicesType.QBO, New Intuit.Ipp.Security.OAuth2RequestValidator("t"))
         ctx.IppConfiguration.BaseUrl.Qbo = shop.Qbo.Folder
-        Call New Intuit.Ipp.DataService.DataService(ctx).Add(New CompanyInfo With {.CompanyName = "Alpine Store LLC", .domain = "QBO"})
+        Call New Intuit.Ipp.DataService.DataService(ctx).Add(New CompanyInfo With {.CompanyName = "North Store LLC", .domain = "QBO"})
         Dim fields As String() = Nothing, saved As String() = Nothing, afterRemove As String() = Nothing
         Dim dialogs = OpenSettings(Sub(settings, shown)
                                        ShowPage(settings, "QB Files")
@@ -101,13 +101,13 @@ Public Class SettingsTests
                                        ShowPage(settings, "QB Files")
                                        settings.btnQBOnLine.PerformClick()
                                        PumpUntil(Function() shown.MessageContaining("already been added") IsNot Nothing)
-                                       settings.lbQBFiles.SelectedIndex = 0
+                                       settings.lbQBFiles.SelectedIndex = 1
                                        settings.btnDelete.PerformClick()
                                        afterRemove = New AppClassHelper.AppSettings(shop.Program.Folder).QBOFileInfoList.Select(Function(f) f.QBCompanyname).ToArray()
                                    End Sub)
 
-        Assert.Equal({"Alpine Store LLC", second, "QBO"}, fields)
-        Assert.Equal({"Alpine Store LLC", "Green Leaf LLC"}, saved.OrderBy(Function(n) n))
+        Assert.Equal({"North Store LLC", second, "QBO"}, fields)
+        Assert.Equal({"Green Leaf LLC", "North Store LLC"}, saved.OrderBy(Function(n) n))
         Assert.Contains("Log Retention Days must be a positive integer.", dialogs.MessageContaining("Please correct the following validation issues:"))
         Assert.Equal({"Green Leaf LLC"}, afterRemove)
     End Sub
@@ -132,10 +132,10 @@ Public Class SettingsTests
         Dim dialogs = OpenSettings(Sub(settings, shown)
                                        PickEntity(settings)
                                        settings.btnEntityClear.PerformClick()
-                                       settings.txtEntityName.Text = "A Second Shop"
+                                       settings.txtEntityName.Text = "Second Shop"
                                        settings.btnEntityAddUpdate.PerformClick()
-                                       partialEntity = New AppClassHelper.AppSettings(shop.Program.Folder).MeadowEntitySettings.Single(Function(e) e.EntityName = "A Second Shop")
-                                       settings.lbEntity.SelectedIndex = 0
+                                       partialEntity = New AppClassHelper.AppSettings(shop.Program.Folder).MeadowEntitySettings.Single(Function(e) e.EntityName = "Second Shop")
+                                       settings.lbEntity.SelectedIndex = 1
                                        settings.btnEntityDelete.PerformClick()
                                        ShowPage(settings, "General")
                                        settings.btnSave.PerformClick()
