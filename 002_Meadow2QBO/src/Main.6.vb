@@ -54,7 +54,7 @@ Partial Public Class Main
                 Me.lblQBFileStatus.Refresh()
                 Dim selectedRealmID As String = DirectCast(Me.cmbSelectLocation.SelectedItem, MeadowEntity).QBRealmID
                 qboFileInfoList = appSettings.QBOFileInfoList
-                ' Connection settings are matched on QBEntityName equal to the location's
+                ' Connection settings are matched on QBPathOrRealm equal to the location's
                 ' realm value. Anything other than exactly one match leaves the method
                 ' unconnected.
                 Dim FIL = From x In qboFileInfoList Where x.QBPathOrRealm = selectedRealmID
@@ -95,8 +95,8 @@ Partial Public Class Main
                     ActiveQBORealmID = entity.QBRealmID
                     'Get company name
                     Dim companyName As String = ""
-                    ' Here the company name is found by QBPathOrRealm, a different key from
-                    ' the QBEntityName lookup above. A miss just leaves the label blank.
+                    ' Here the company name is found by QBPathOrRealm, the same key as
+                    ' the lookup above. A miss just leaves the label blank.
                     Dim fornia = From x In appSettings.QBOFileInfoList Where x.QBPathOrRealm = ActiveQBORealmID
                     If fornia.Count = 1 Then companyName = fornia.Single.QBCompanyname
                     Me.lblQBFileStatus.ForeColor = Color.Green
