@@ -93,4 +93,14 @@ Public Class BillsTests
         Assert.Contains("Bill Ref 501 for Vendor North Farm already exists", shop.Program.Log())
     End Sub
 
+    <Fact>
+    Public Sub ProcessSelected_PostsTheTickedBills()
+        shop.Meadow.Write("purchase-orders", {PurchaseOrder(501, day1, "North Farm")})
+
+        shop.Click("btnProcessSelected", "Processing is completed", Sub(main) main.cbProcessBills.Checked = True)
+
+        Assert.Equal({"501"}, Bills().Select(Function(b) b.DocNumber))
+        Assert.Equal(day2, shop.SavedEntity().BillLastProcessed)
+    End Sub
+
 End Class
