@@ -89,6 +89,9 @@ Public Class MeadowData
     ''' Orders of the range, added to what ReturnsData left: gross sales, line discounts and cost per
     ''' category; order discounts split Adult/Medical; credits, adjustments, loyalty, fees, taxes and
     ''' payments per type. An order without payments is paid by "Missing Payment" for its grand total.
+    ''' An order belongs to the business day of its creation time. Order discounts stay whole (the
+    ''' invoice shows them only with ShowDiscount), and taxes included in prices are not taken out of
+    ''' sales: in both cases the invoice's Sales Tax Offset line absorbs the difference.
     ''' </summary>
     Public Sub SalesData(entity As MeadowEntity, startDate As Date, endDate As Date)
         For Each order In AppMethodHelper.MeadowAPI.GetOrders(startDate.Date, endDate.Date, 0, AppMethodHelper.adjustLocalTime)
