@@ -177,8 +177,10 @@ Partial Public Class Main
                             .Amount = lineAmount, .AmountSpecified = True, .Description = "Meadow " & poLine.ProductType, .AnyIntuitObject = lineDetail})
                     Next
                     If validBillItems Then
+                        ' AddBillToQB takes the total excise ByRef and may reduce it; the purchase order keeps its own.
+                        Dim totalExciseTaxAmount As Decimal = po.TotalExcise
                         AddBillToQB(billDate, bill, billLines, Nothing, vendorList, validBillItems, dayBillsCreated, someBillsCreated,
-                                    lineExciseTaxAmount, po.TotalExcise, po.ShipHandle, _authTicketInfo, _qBOnlineHelper)
+                                    lineExciseTaxAmount, totalExciseTaxAmount, po.ShipHandle, _authTicketInfo, _qBOnlineHelper)
                     Else
                         dayBillsCreated = False
                     End If
