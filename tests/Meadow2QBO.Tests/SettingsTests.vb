@@ -41,11 +41,13 @@ Public Class SettingsTests
         settings.tvSettings.SelectedNode = settings.tvSettings.Nodes(0).Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = page)
     End Sub
 
-    ''' <summary>Picks the shop's entity on the Entity page and waits for its QuickBooks lists.</summary>
-    Private Shared Sub PickEntity(settings As AppSettingsTree)
+    ''' <summary>Picks the shop's entity on the Entity page and waits until its QuickBooks lists are loaded
+    ''' and its saved choices restored: of the two list loads the pick starts, the one that restores them may end last.</summary>
+    Private Sub PickEntity(settings As AppSettingsTree)
         ShowPage(settings, "Entity")
         settings.lbEntity.SelectedIndex = 0
-        PumpUntil(Function() settings.lblQBFileStatus.Text = "Green Leaf LLC" AndAlso settings.cmbFeesItem.Items.Count > 0)
+        PumpUntil(Function() settings.lblQBFileStatus.Text = "Green Leaf LLC" AndAlso settings.btnEntityAddUpdate.Enabled AndAlso
+                      Equals(settings.cmbFeesItem.SelectedValue, shop.Ids("Fees")))
     End Sub
 
     <Fact>
