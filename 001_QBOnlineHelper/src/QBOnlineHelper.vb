@@ -104,22 +104,24 @@ Public Class QBOnlineHelper
 
         ' The registry values must be in place before the form and its browser control are
         ' created, which is why SetBrowserFeatureControlKey runs first.
-        Dim AuthForm As New AuthFormIE
+        ' Using disposes the form and its browser control once the dialog is done with.
+        Using AuthForm As New AuthFormIE
 
-        AuthForm.Initialize(authorizeUrl, _redirectURL)
+            AuthForm.Initialize(authorizeUrl, _redirectURL)
 
-        AuthForm.ShowDialog()
+            AuthForm.ShowDialog()
 
-        ' If the user closes the window without finishing, RealmId stays empty and all three
-        ' fields of the returned ticket remain "".
-        If Not AuthForm.RealmId Is Nothing Then
-            If Not String.IsNullOrEmpty(AuthForm.RealmId) Then
-                _authTicketInfo.realmId = AuthForm.RealmId
-                Dim tokenResp As Intuit.Ipp.OAuth2PlatformClient.TokenResponse = Await oauth2Client.GetBearerTokenAsync(AuthForm.Code)
-                _authTicketInfo.authTicket = tokenResp.AccessToken
-                _authTicketInfo.refreshToken = tokenResp.RefreshToken
+            ' If the user closes the window without finishing, RealmId stays empty and all three
+            ' fields of the returned ticket remain "".
+            If Not AuthForm.RealmId Is Nothing Then
+                If Not String.IsNullOrEmpty(AuthForm.RealmId) Then
+                    _authTicketInfo.realmId = AuthForm.RealmId
+                    Dim tokenResp As Intuit.Ipp.OAuth2PlatformClient.TokenResponse = Await oauth2Client.GetBearerTokenAsync(AuthForm.Code)
+                    _authTicketInfo.authTicket = tokenResp.AccessToken
+                    _authTicketInfo.refreshToken = tokenResp.RefreshToken
+                End If
             End If
-        End If
+        End Using
 
         Return _authTicketInfo
 
@@ -133,9 +135,8 @@ Public Class QBOnlineHelper
 
         Dim sb As New StringBuilder()
 
-        ' Any failure, including a closed window or a failed code exchange, is swallowed. The
-        ' caller then gets a ticket with empty fields, or with realmId set but authTicket empty,
-        ' instead of an exception.
+        ' A window closed early gives a ticket with empty fields. A failure, such as a failed
+        ' code exchange, reaches the caller as an exception.
         Try
             'QBO Stuff
             System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -146,23 +147,26 @@ Public Class QBOnlineHelper
             'get the url to connect to QBO
             Dim authorizeUrl As String = oauth2Client.GetAuthorizationURL(ListOfScopes)
 
-            Dim AuthForm As New AuthFormChrome
+            ' Using disposes the form and its browser control once the dialog is done with.
+            Using AuthForm As New AuthFormChrome
 
-            AuthForm.Initialize(authorizeUrl, _redirectURL, _termsOfServiceUrl, _dataPrivacyUrl)
+                AuthForm.Initialize(authorizeUrl, _redirectURL, _termsOfServiceUrl, _dataPrivacyUrl)
 
-            AuthForm.ShowDialog()
+                AuthForm.ShowDialog()
 
-            If Not AuthForm.RealmId Is Nothing Then
-                If Not String.IsNullOrEmpty(AuthForm.RealmId) Then
-                    _authTicketInfo.realmId = AuthForm.RealmId
-                    Dim tokenResp As Intuit.Ipp.OAuth2PlatformClient.TokenResponse = Await oauth2Client.GetBearerTokenAsync(AuthForm.Code)
-                    _authTicketInfo.authTicket = tokenResp.AccessToken
-                    _authTicketInfo.refreshToken = tokenResp.RefreshToken
+                If Not AuthForm.RealmId Is Nothing Then
+                    If Not String.IsNullOrEmpty(AuthForm.RealmId) Then
+                        _authTicketInfo.realmId = AuthForm.RealmId
+                        Dim tokenResp As Intuit.Ipp.OAuth2PlatformClient.TokenResponse = Await oauth2Client.GetBearerTokenAsync(AuthForm.Code)
+                        _authTicketInfo.authTicket = tokenResp.AccessToken
+                        _authTicketInfo.refreshToken = tokenResp.RefreshToken
 
+                    End If
                 End If
-            End If
+            End Using
 
         Catch ex As Exception
+            Throw
         End Try
 
         Return _authTicketInfo

@@ -44,15 +44,15 @@ Public Class AppClassHelper
         End Function
         Public Sub Save(ByVal FullFileName As String)
             Try
-                ' The old file is deleted before writing. If Serialize then throws, no settings
-                ' file is left at that path.
+                ' The settings are written to a new file first, and the old file is replaced only
+                ' once that has succeeded. If Serialize throws, the old file is kept.
+                Serialize(Of AppSettings)(Me, FullFileName & ".new")
                 If IO.File.Exists(FullFileName) Then
                     'delete the current config file
                     IO.File.Delete(FullFileName)
                 End If
 
-                'serialize the current settings xml to the file.
-                Serialize(Of AppSettings)(Me, FullFileName)
+                IO.File.Move(FullFileName & ".new", FullFileName)
             Catch ex As Exception
                 ' Only the inner message is carried over. The original exception type and stack
                 ' trace are not attached.
@@ -68,27 +68,30 @@ Public Class AppClassHelper
             xmlSettings.Indent = True
             ' CloseOutput makes closing the writer also release the file it opened at this path.
             xmlSettings.CloseOutput = True
-            Dim xmlWriter = System.Xml.XmlWriter.Create(sConfigFilePath, xmlSettings)
-            xmlSerial.Serialize(xmlWriter, obj)
-            xmlWriter.Flush()
-            xmlWriter.Close()
+            Using xmlWriter = System.Xml.XmlWriter.Create(sConfigFilePath, xmlSettings)
+                xmlSerial.Serialize(xmlWriter, obj)
+                xmlWriter.Flush()
+                xmlWriter.Close()
+            End Using
         End Sub
         Private Function Deserialize(Of T)(ByVal xml As String) As T
             Dim xmlSerial As New System.Xml.Serialization.XmlSerializer(GetType(T))
             'read in the config xml file.
-            Dim fs As New System.IO.FileStream(xml, System.IO.FileMode.Open)
-            Dim reader As New System.Xml.XmlTextReader(fs)
-            'if the xml file is ready to deserialze...deserialze it. Otherwise return nothing.
-            If xmlSerial.CanDeserialize(reader) Then
-                Dim setting As T = xmlSerial.Deserialize(reader)
-                reader.Close()
-                Return setting
-            Else
-                reader.Close()
-                ' For a class type T this returns Nothing, which the constructor treats as
-                ' "nothing loaded".
-                Return Nothing
-            End If
+            ' Opened for reading only, and closed by Using when the file does not deserialize.
+            Using fs As New System.IO.FileStream(xml, System.IO.FileMode.Open, System.IO.FileAccess.Read)
+                Dim reader As New System.Xml.XmlTextReader(fs)
+                'if the xml file is ready to deserialze...deserialze it. Otherwise return nothing.
+                If xmlSerial.CanDeserialize(reader) Then
+                    Dim setting As T = xmlSerial.Deserialize(reader)
+                    reader.Close()
+                    Return setting
+                Else
+                    reader.Close()
+                    ' For a class type T this returns Nothing, which the constructor treats as
+                    ' "nothing loaded".
+                    Return Nothing
+                End If
+            End Using
         End Function
         ''' <summary>
         ''' Always returns an object, never Nothing. When no match is found, callers get a fresh

@@ -52,6 +52,7 @@ Module AppMethodHelper
             If Not String.IsNullOrEmpty(URL) Then
                 Dim _URLRequest As System.Net.WebRequest = Net.WebRequest.Create(URL)
                 Dim test As System.Net.WebResponse = _URLRequest.GetResponse
+                test.Close()
 
 
             Else

@@ -115,7 +115,7 @@ Partial Public Class AppSettingsTree
                 ' initializing is held True while the selection and buttons are set in code, then
                 ' set back to False.
                 initializing = True
-                If lbQBFileInfoLastIndex > 0 Then
+                If lbQBFileInfoLastIndex >= 0 Then
                     lbQBFiles.SelectedIndex = lbQBFileInfoLastIndex
                 Else
                     lbQBFiles.SelectedIndex = -1
@@ -238,9 +238,9 @@ Partial Public Class AppSettingsTree
                             lblQBFileStatus.Refresh()
                         End If
                         _authTicketInfo = New QBOnlineHelper.QBOnlineHelper.AuthTicketInfo
-                        ' SelectedItem is late-bound here, so the combo must already have a
-                        ' selection or this line fails.
-                        _authTicketInfo.realmId = cmbEntityQBFile.SelectedItem.QBPathOrRealm
+                        ' SelectedValue is the selected file's realm, or Nothing when the entity's
+                        ' realm matches no file in the combo.
+                        _authTicketInfo.realmId = cmbEntityQBFile.SelectedValue
                         ' The lookup runs against appSettings.QBOFileInfoList, not qbFileInfoList,
                         ' because the combo list holds field-by-field copies; only changes made to
                         ' appSettings' own objects reach the file saved below.
@@ -494,9 +494,8 @@ Partial Public Class AppSettingsTree
                 If RtnVal = DialogResult.OK Then
                     defaultSharedFolderPath = MyDialog.SelectedPath
                 Else
-                    ' Cancelling the dialog clears the shared folder text rather than keeping the
-                    ' earlier path.
-                    defaultSharedFolderPath = ""
+                    ' Cancelling the dialog keeps the earlier path.
+                    defaultSharedFolderPath = txtSharedFolder.Text
                 End If
                 txtSharedFolder.Text = defaultSharedFolderPath
             Catch ex1 As AccessViolationException

@@ -47,10 +47,12 @@ Partial Public Class AppSettingsTree
 
     Private Sub SaveSettings()
         Dim errorMsg As String = ""
-        ' Checks run only in changemode. Otherwise the settings are saved without validation.
+        ' All checks run only in changemode. Otherwise only the log retention, which the save
+        ' converts to a number, is checked.
         If changemode Then
             errorMsg = ValidateSettings()
-
+        Else
+            errorMsg = ValidateLogRetention(errorMsg)
         End If
 
         If String.IsNullOrEmpty(errorMsg) Then

@@ -59,6 +59,7 @@ Partial Public Class AppSettingsTree
         dtBillLastProcessed.Value = dtBillLastProcessed.MinDate
         dtBillCreditLastProcessed.Value = dtBillCreditLastProcessed.MinDate
         dtDropLastProcessed.Value = dtDropLastProcessed.MinDate
+        dtInvAdjustProcessed.Value = dtInvAdjustProcessed.MinDate
 
         btnEntityAddUpdate.Text = "Add"
         btnEntityClear.Text = "Clear"

@@ -417,10 +417,11 @@ Partial Public Class AppSettingsTree
             Dim comboItem As Object = _combo.Items(e.Index)
             Dim s As String = _combo.GetItemText(comboItem)
             e.DrawBackground()
-            Dim myBrush As New SolidBrush(e.ForeColor)
-            ' Draw the current item text based on the current Font 
-            ' and the custom brush settings.
-            e.Graphics.DrawString(s, e.Font, myBrush, e.Bounds)
+            Using myBrush As New SolidBrush(e.ForeColor)
+                ' Draw the current item text based on the current Font 
+                ' and the custom brush settings.
+                e.Graphics.DrawString(s, e.Font, myBrush, e.Bounds)
+            End Using
             ' The full item text is shown as a tooltip for 2000 ms as each item is drawn.
             ' DropDownClosed hides it so it does not linger.
             ToolTip1.Show(s, _combo, 2000)

@@ -25,9 +25,10 @@ Partial Public Class AppSettingsTree
         ' early Exit Sub when no client ID is set.
         Me.WaitCursor()
 
-        ' The buttons are disabled while lists load. They are re-enabled only by the matching
-        ' check at the end of the Try, which is skipped when an exception reaches the outer Catch.
-        If Not String.IsNullOrEmpty(cmbEntityQBFile.SelectedValue) Then
+        ' The buttons are disabled while lists load, which needs a client ID. They are re-enabled
+        ' only by the matching check at the end of the Try, which is skipped when an exception
+        ' reaches the outer Catch.
+        If Not String.IsNullOrEmpty(cmbEntityQBFile.SelectedValue) AndAlso Not String.IsNullOrEmpty(qboConnection.ClientID) Then
             Me.lblQBFileStatus.ForeColor = Color.Red
             Me.lblQBFileStatus.Text = "Loading data for " + cmbEntityQBFile.SelectedItem.QBCompanyname
             Me.lblQBFileStatus.Refresh()
@@ -570,12 +571,13 @@ Partial Public Class AppSettingsTree
             Next
 
             If Me.qbDiscountItemList.Count = 1 Then
+            Else
+                ' A company without such items turns the option off.
                 If Me.cbShowDiscount.Checked And Me.qbDiscountItemList.Count = 0 Then
                     Me.cbShowDiscount.Checked = False
                     Me.lblDiscountItem.Visible = Me.cbShowDiscount.Checked
                     Me.cmbDiscountItem.Visible = Me.cbShowDiscount.Checked
                 End If
-            Else
                 Me.qbDiscountItemList.Sort(Function(x, y) x.FullyQualifiedName.CompareTo(y.FullyQualifiedName))
                 Dim newItem As New Intuit.Ipp.Data.Item
                 newItem.Id = ""
@@ -598,12 +600,13 @@ Partial Public Class AppSettingsTree
             Next
 
             If Me.qbReturnItemList.Count = 1 Then
+            Else
+                ' A company without such items turns the option off.
                 If Me.cbShowReturn.Checked And Me.qbReturnItemList.Count = 0 Then
                     Me.cbShowReturn.Checked = False
                     Me.lblReturnItem.Visible = Me.cbShowReturn.Checked
                     Me.cmbReturnItem.Visible = Me.cbShowReturn.Checked
                 End If
-            Else
                 Me.qbReturnItemList.Sort(Function(x, y) x.FullyQualifiedName.CompareTo(y.FullyQualifiedName))
                 Dim newItem As New Intuit.Ipp.Data.Item
                 newItem.Id = ""

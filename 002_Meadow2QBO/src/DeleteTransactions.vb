@@ -214,9 +214,9 @@ Public Class DeleteTransactions
     End Sub
 
     ''' <summary>
-    ''' Sales are processed before COGS. Each delete method catches its own errors, so the
-    ''' completion message appears even when individual deletes failed and were reported in their
-    ''' own message boxes.
+    ''' Sales are processed before COGS. Each delete method catches the errors of single deletes, so
+    ''' the completion message appears even when individual deletes failed and were reported in their
+    ''' own message boxes; a failed query ends the run with the error message instead.
     ''' </summary>
     Private Sub btnProcess_Click(sender As Object, e As EventArgs) Handles btnProcess.Click
 
@@ -491,7 +491,8 @@ Public Class DeleteTransactions
             End If
 
         Catch ex As Exception
-
+            ' A failed query is reported by btnProcess_Click instead of the completion message.
+            Throw
         End Try
 
 
@@ -634,7 +635,7 @@ Public Class DeleteTransactions
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
         lblStatus.Text = ""
@@ -740,7 +741,7 @@ Public Class DeleteTransactions
 
         ' Switching to a different realm clears ActiveQBORealmID, which forces the reconnect
         ' below. Selecting the same realm again reuses the existing connection.
-        If Not entity.QBRealmID.Equals(ActiveQBORealmID) AndAlso Not String.IsNullOrEmpty(ActiveQBORealmID) Then
+        If Not String.Equals(entity.QBRealmID, ActiveQBORealmID) AndAlso Not String.IsNullOrEmpty(ActiveQBORealmID) Then
             lblQBFileStatus.ForeColor = Color.Red
             lblQBFileStatus.Text = "Closing Connection"
             lblQBFileStatus.Refresh()

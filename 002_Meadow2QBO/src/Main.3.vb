@@ -391,6 +391,7 @@ Partial Public Class Main
             If Not hideGUI Then
                 MessageBox.Show("Error adding Vendor:" & ControlChars.Lf & ControlChars.Lf & ex.Message)
             End If
+            vendor = Nothing
         End Try
 
         If vendor IsNot Nothing Then

@@ -191,12 +191,13 @@ Partial Public Class Main
                 End If
             End If
 
-            ' Returns are loaded before sales. A fetch failure is only shown to the user, so the
-            ' run goes on with whatever data was loaded.
+            ' Returns are loaded before sales. A fetch failure is shown to the user and counted as
+            ' a validation error, so nothing is posted from partial data.
             Try
                 meadowData.ReturnsData(entity, startDate, endDate)
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Meadow Data", MessageBoxButtons.OK)
+                meadowData.ValidationErrors.Add(ex.Message)
             Finally
                 lblStatus.Text = ""
                 lblStatus.Refresh()
@@ -206,6 +207,7 @@ Partial Public Class Main
                 meadowData.SalesData(entity, startDate, endDate)
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Meadow Data", MessageBoxButtons.OK)
+                meadowData.ValidationErrors.Add(ex.Message)
             Finally
                 lblStatus.Text = ""
                 lblStatus.Refresh()

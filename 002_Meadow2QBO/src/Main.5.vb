@@ -47,11 +47,12 @@ Partial Public Class Main
             End If
 
             Try
-                ' A failed fetch is only shown; the step below still runs on whatever POList
-                ' holds.
+                ' A failed fetch is shown and empties POList, so no bill is posted from a partial
+                ' list.
                 meadowData.PurchaseOrderData(entity, billStartDate, billCutoffDate)
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Exception Error", MessageBoxButtons.OK)
+                meadowData.POList.Clear()
             Finally
                 lblStatus.Text = ""
                 lblStatus.Refresh()
@@ -142,6 +143,10 @@ Partial Public Class Main
                     End If
                     vendorList = _qBOnlineHelper.GetList(Of Vendor)("SELECT * FROM Vendor WHERE DisplayName = '" & _qBOnlineHelper.EscapeText(vendorName) & "'", _authTicketInfo, "")
                     Dim vendor As Vendor = If(vendorList.Count > 0, vendorList(0), AddVendor(_authTicketInfo, _qBOnlineHelper, vendorName, po.VendorRow))
+                    If vendor Is Nothing Then
+                        dayBillsCreated = False
+                        Continue For
+                    End If
 
                     Dim bill As New Bill
                     bill.VendorRef = New ReferenceType With {.Value = vendor.Id, .name = vendorName}

@@ -42,7 +42,7 @@ Partial Public Class Main
             CommonMethod.LogEntry(logFile, "-- Invoice Processing is started --", False)
             ' Moving to a location on a different company drops the active company before
             ' reconnecting.
-            If Not entity.QBRealmID.Equals(ActiveQBORealmID) Then
+            If Not String.Equals(entity.QBRealmID, ActiveQBORealmID) Then
                 Me.lblQBFileStatus.ForeColor = Color.Red
                 Me.lblQBFileStatus.Text = "Closing Connection to " & Path.GetFileName(ActiveQBORealmID)
                 Me.lblQBFileStatus.Refresh()
@@ -254,7 +254,7 @@ Partial Public Class Main
                                                 ' leaves only the line loop, so a later matching
                                                 ' invoice overwrites reexistRef and docnumber.
                                                 If Me.classTrackingPerTxn Then
-                                                    If DirectCast(ino, Intuit.Ipp.Data.SalesTransaction).ClassRef.Value = txID Then
+                                                    If DirectCast(ino, Intuit.Ipp.Data.SalesTransaction).ClassRef?.Value = txID Then
                                                         createre = True
                                                         linked = True
                                                         reexistRef = ino.Id
@@ -265,7 +265,7 @@ Partial Public Class Main
                                                     'One of the Invoice's ItemDetail has the Class Name
                                                     For Each line As Intuit.Ipp.Data.Line In ino.Line
                                                         If line.DetailType = Intuit.Ipp.Data.LineDetailTypeEnum.SalesItemLineDetail Then
-                                                            If DirectCast(line.AnyIntuitObject, Intuit.Ipp.Data.SalesItemLineDetail).ClassRef.Value = txID Then
+                                                            If DirectCast(line.AnyIntuitObject, Intuit.Ipp.Data.SalesItemLineDetail).ClassRef?.Value = txID Then
                                                                 createre = True
                                                                 linked = True
                                                                 reexistRef = ino.Id
@@ -285,6 +285,10 @@ Partial Public Class Main
                                     End If
                                 End If
                             Catch goofyerror As Exception
+                                ' A failed lookup ends the day before anything is posted twice, and the
+                                ' saved date stops here.
+                                okToLink = False
+                                Throw
                             End Try
 
                             ' This block only builds the log message. It lists every matching
@@ -297,7 +301,7 @@ Partial Public Class Main
                                     If Me.classTrackingEnabled Then
                                         'Invoice has transaction class defined
                                         If Me.classTrackingPerTxn Then
-                                            If DirectCast(ajji, Intuit.Ipp.Data.SalesTransaction).ClassRef.Value = txID Then
+                                            If DirectCast(ajji, Intuit.Ipp.Data.SalesTransaction).ClassRef?.Value = txID Then
                                                 If Not String.IsNullOrEmpty(invExistss) Then
                                                     invExistss += ", "
                                                 End If
@@ -308,7 +312,7 @@ Partial Public Class Main
                                             'One of the Invoice's ItemDetail has the Class Name
                                             For Each line As Intuit.Ipp.Data.Line In ajji.Line
                                                 If line.DetailType = Intuit.Ipp.Data.LineDetailTypeEnum.SalesItemLineDetail Then
-                                                    If DirectCast(line.AnyIntuitObject, Intuit.Ipp.Data.SalesItemLineDetail).ClassRef.Value = txID Then
+                                                    If DirectCast(line.AnyIntuitObject, Intuit.Ipp.Data.SalesItemLineDetail).ClassRef?.Value = txID Then
                                                         If Not String.IsNullOrEmpty(invExistss) Then
                                                             invExistss += ", "
                                                         End If
@@ -974,9 +978,10 @@ Partial Public Class Main
                                                 MessageBox.Show(errmsg, "File Selection", MessageBoxButtons.OK)
                                                 rq = rq.AddDays(1)
                                                 okToLink = False
-                                                ' With linked False, the COGS entry is skipped and
-                                                ' the saved date does not move.
+                                                ' The day ends here, before its payments and COGS entry,
+                                                ' and the saved date does not move.
                                                 linked = False
+                                                Continue Do
                                             End Try
                                         End If
 
@@ -1018,8 +1023,8 @@ Partial Public Class Main
                                                                     ' reference number, together with the payment method
                                                                     ' id.
                                                                     If payInvVal.Length > 21 Then payInvVal = payInvVal.Substring(0, 21)
-                                                                    If fReceipt.PaymentMethodRef.Value = payment.QBPaymentMethodListID And
-                                                                       fReceipt.PaymentRefNum.ToUpper = payInvVal.ToUpper Then
+                                                                    If fReceipt.PaymentMethodRef?.Value = payment.QBPaymentMethodListID And
+                                                                       fReceipt.PaymentRefNum?.ToUpper = payInvVal.ToUpper Then
                                                                         For Each pline As Intuit.Ipp.Data.Line In fReceipt.Line
                                                                             If pline.DetailType = Intuit.Ipp.Data.LineDetailTypeEnum.PaymentLineDetail Then
                                                                                 For Each ajii As Intuit.Ipp.Data.LinkedTxn In pline.LinkedTxn
@@ -1062,6 +1067,8 @@ Partial Public Class Main
                                                         End If
                                                     End If
                                                 Catch goofyerror As Exception
+                                                    okToLink = False
+                                                    Throw
                                                 End Try
 
                                                 ' payExists is never set True in this branch, so a
@@ -1105,7 +1112,7 @@ Partial Public Class Main
                                                             For Each fReceipt As Intuit.Ipp.Data.CreditMemo In existsCreditMemo
                                                                 For Each pline As Intuit.Ipp.Data.Line In fReceipt.Line
                                                                     If pline.DetailType = Intuit.Ipp.Data.LineDetailTypeEnum.SalesItemLineDetail Then
-                                                                        If DirectCast(pline.AnyIntuitObject, Intuit.Ipp.Data.SalesItemLineDetail).ClassRef.Value = txID Then
+                                                                        If DirectCast(pline.AnyIntuitObject, Intuit.Ipp.Data.SalesItemLineDetail).ClassRef?.Value = txID Then
                                                                             payExists = True
                                                                             CommonMethod.LogEntry(logFile, "Meadow payment type '" & payment.MeadowValue & "' credit memo already exists for Invoice " & invoice.DocNumber & ". New Credit Memo is not added.", False)
                                                                             Exit For
@@ -1116,6 +1123,8 @@ Partial Public Class Main
                                                         End If
                                                     End If
                                                 Catch goofyerror As Exception
+                                                    okToLink = False
+                                                    Throw
                                                 End Try
                                                 If Not payExists Then
 
@@ -1133,6 +1142,9 @@ Partial Public Class Main
                                                             errmsg &= vbLf & vbLf & "Inner Exception " & ex.InnerException.Message
                                                         End If
                                                         MessageBox.Show(errmsg, "File Selection", MessageBoxButtons.OK)
+                                                        ' As for the invoice: the day ends here and the saved date stops.
+                                                        okToLink = False
+                                                        Continue Do
                                                     End Try
                                                 End If
                                             End If
@@ -1157,7 +1169,7 @@ Partial Public Class Main
                                                             For Each fReceipt As Intuit.Ipp.Data.JournalEntry In existsJournal
                                                                 For Each pline As Intuit.Ipp.Data.Line In fReceipt.Line
                                                                     If pline.DetailType = Intuit.Ipp.Data.LineDetailTypeEnum.JournalEntryLineDetail Then
-                                                                        If DirectCast(pline.AnyIntuitObject, Intuit.Ipp.Data.JournalEntryLineDetail).ClassRef.Value = txID Then
+                                                                        If DirectCast(pline.AnyIntuitObject, Intuit.Ipp.Data.JournalEntryLineDetail).ClassRef?.Value = txID Then
                                                                             cogsExists = True
                                                                             journalPosted = True
                                                                             Exit For
@@ -1172,6 +1184,8 @@ Partial Public Class Main
                                                     End If
                                                 End If
                                             Catch goofyerror As Exception
+                                                okToLink = False
+                                                Throw
                                             End Try
 
                                             'For COGS

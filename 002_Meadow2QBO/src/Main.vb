@@ -265,6 +265,9 @@ Partial Public Class Main
             ResetForm()
 
         Catch ex As Exception
+            ' The cause is logged and shown before the form closes.
+            CommonMethod.LogEntry(logFile, "Exception while starting: " & ex.Message, True)
+            If Not hideGUI Then MessageBox.Show("Error starting the program:" & vbLf & vbLf & ex.Message, "Start Error", MessageBoxButtons.OK)
             Me.Close()
             Exit Sub
         End Try

@@ -205,23 +205,24 @@ Public Class PaymentItemMap
 
     ' The lists live in the shared settings, so they are sorted and given the placeholder in
     ' place. The first-entry check keeps a second opening of this form from inserting the
-    ' placeholder twice. A list with exactly one entry is left unchanged.
-    If Not parentAppSettings.qbPaymentMethodList.Count = 1 AndAlso parentAppSettings.qbPaymentMethodList(0).Name <> qbPaymentMethodNone.Name Then
+    ' placeholder twice. A list with exactly one entry is left unchanged; an empty one gets the
+    ' placeholder alone.
+    If Not parentAppSettings.qbPaymentMethodList.Count = 1 AndAlso (parentAppSettings.qbPaymentMethodList.Count = 0 OrElse parentAppSettings.qbPaymentMethodList(0).Name <> qbPaymentMethodNone.Name) Then
       parentAppSettings.qbPaymentMethodList.Sort(Function(x As PaymentMethod, y As PaymentMethod) x.Name.CompareTo(y.Name))
       parentAppSettings.qbPaymentMethodList.Insert(0, qbPaymentMethodNone)
     End If
 
-    If Not parentAppSettings.qbDepositAccountList.Count = 1 AndAlso parentAppSettings.qbDepositAccountList(0).FullyQualifiedName <> qbDepositAcctNone.FullyQualifiedName Then
+    If Not parentAppSettings.qbDepositAccountList.Count = 1 AndAlso (parentAppSettings.qbDepositAccountList.Count = 0 OrElse parentAppSettings.qbDepositAccountList(0).FullyQualifiedName <> qbDepositAcctNone.FullyQualifiedName) Then
       parentAppSettings.qbDepositAccountList.Sort(Function(x As Account, y As Account) x.FullyQualifiedName.CompareTo(y.FullyQualifiedName))
       parentAppSettings.qbDepositAccountList.Insert(0, qbDepositAcctNone)
     End If
 
-    If Not parentAppSettings.qbCMPaymentItemList.Count = 1 AndAlso parentAppSettings.qbCMPaymentItemList(0).FullyQualifiedName <> qbItemNone.FullyQualifiedName Then
+    If Not parentAppSettings.qbCMPaymentItemList.Count = 1 AndAlso (parentAppSettings.qbCMPaymentItemList.Count = 0 OrElse parentAppSettings.qbCMPaymentItemList(0).FullyQualifiedName <> qbItemNone.FullyQualifiedName) Then
       parentAppSettings.qbCMPaymentItemList.Sort(Function(x As Item, y As Item) x.FullyQualifiedName.CompareTo(y.FullyQualifiedName))
       parentAppSettings.qbCMPaymentItemList.Insert(0, qbItemNone)
     End If
 
-    If Not parentAppSettings.qbCMPaymentOffsetItemList.Count = 1 AndAlso parentAppSettings.qbCMPaymentOffsetItemList(0).FullyQualifiedName <> qbItemNone.FullyQualifiedName Then
+    If Not parentAppSettings.qbCMPaymentOffsetItemList.Count = 1 AndAlso (parentAppSettings.qbCMPaymentOffsetItemList.Count = 0 OrElse parentAppSettings.qbCMPaymentOffsetItemList(0).FullyQualifiedName <> qbItemNone.FullyQualifiedName) Then
       parentAppSettings.qbCMPaymentOffsetItemList.Sort(Function(x As Item, y As Item) x.FullyQualifiedName.CompareTo(y.FullyQualifiedName))
       parentAppSettings.qbCMPaymentOffsetItemList.Insert(0, qbItemNone)
     End If
@@ -352,6 +353,9 @@ Public Class PaymentItemMap
     If TypeOf e.Control Is ComboBox Then
       Dim cb As ComboBox = TryCast(e.Control, ComboBox)
       cb.DrawMode = System.Windows.Forms.DrawMode.OwnerDrawFixed
+      ' The grid reuses its editing combo, so the handlers of an earlier edit are removed first.
+      RemoveHandler cb.DrawItem, AddressOf Cb_DrawItem
+      RemoveHandler cb.DropDownClosed, AddressOf Cb_DropDownClosed
       AddHandler cb.DrawItem, AddressOf Cb_DrawItem
       AddHandler cb.DropDownClosed, AddressOf Cb_DropDownClosed
     End If

@@ -73,22 +73,22 @@ Public Class ProductItemMap
             ' The lists live in the shared app settings, so the placeholder goes in only when the
             ' first entry is not already "<Not Selected>". Reopening the dialog therefore does not
             ' add a second one. A list with exactly one entry is left unsorted and gets no
-            ' placeholder.
+            ' placeholder; an empty one gets the placeholder alone.
             If parentAppSettings.qboNonInventoryItemList.Count <> 1 Then
-                If parentAppSettings.qboNonInventoryItemList(0).FullyQualifiedName <> qbNotSelectedItem.FullyQualifiedName Then
+                If parentAppSettings.qboNonInventoryItemList.Count = 0 OrElse parentAppSettings.qboNonInventoryItemList(0).FullyQualifiedName <> qbNotSelectedItem.FullyQualifiedName Then
                     ' Sorting comes before the insert so that the placeholder stays at index 0.
                     parentAppSettings.qboNonInventoryItemList.Sort(Function(x, y) x.FullyQualifiedName.CompareTo(y.FullyQualifiedName))
                     parentAppSettings.qboNonInventoryItemList.Insert(0, qbNotSelectedItem)
                 End If
             End If
             If parentAppSettings.qbInvAssetAccountList.Count <> 1 Then
-                If parentAppSettings.qbInvAssetAccountList(0).FullyQualifiedName <> qbNotSelectedAssetAcct.FullyQualifiedName Then
+                If parentAppSettings.qbInvAssetAccountList.Count = 0 OrElse parentAppSettings.qbInvAssetAccountList(0).FullyQualifiedName <> qbNotSelectedAssetAcct.FullyQualifiedName Then
                     parentAppSettings.qbInvAssetAccountList.Sort(Function(x, y) x.FullyQualifiedName.CompareTo(y.FullyQualifiedName))
                     parentAppSettings.qbInvAssetAccountList.Insert(0, qbNotSelectedAssetAcct)
                 End If
             End If
             If parentAppSettings.qbCOGSAccountList.Count <> 1 Then
-                If parentAppSettings.qbCOGSAccountList(0).FullyQualifiedName <> qbNotSelectedAssetAcct.FullyQualifiedName Then
+                If parentAppSettings.qbCOGSAccountList.Count = 0 OrElse parentAppSettings.qbCOGSAccountList(0).FullyQualifiedName <> qbNotSelectedAssetAcct.FullyQualifiedName Then
                     parentAppSettings.qbCOGSAccountList.Sort(Function(x, y) x.FullyQualifiedName.CompareTo(y.FullyQualifiedName))
                     ' The same placeholder Account instance is inserted into all four account
                     ' lists.
@@ -96,13 +96,13 @@ Public Class ProductItemMap
                 End If
             End If
             If parentAppSettings.qbCOGSAdultAccountList.Count <> 1 Then
-                If parentAppSettings.qbCOGSAdultAccountList(0).FullyQualifiedName <> qbNotSelectedAssetAcct.FullyQualifiedName Then
+                If parentAppSettings.qbCOGSAdultAccountList.Count = 0 OrElse parentAppSettings.qbCOGSAdultAccountList(0).FullyQualifiedName <> qbNotSelectedAssetAcct.FullyQualifiedName Then
                     parentAppSettings.qbCOGSAdultAccountList.Sort(Function(x, y) x.FullyQualifiedName.CompareTo(y.FullyQualifiedName))
                     parentAppSettings.qbCOGSAdultAccountList.Insert(0, qbNotSelectedAssetAcct)
                 End If
             End If
             If parentAppSettings.qbCOGSMedicalAccountList.Count <> 1 Then
-                If parentAppSettings.qbCOGSMedicalAccountList(0).FullyQualifiedName <> qbNotSelectedAssetAcct.FullyQualifiedName Then
+                If parentAppSettings.qbCOGSMedicalAccountList.Count = 0 OrElse parentAppSettings.qbCOGSMedicalAccountList(0).FullyQualifiedName <> qbNotSelectedAssetAcct.FullyQualifiedName Then
                     parentAppSettings.qbCOGSMedicalAccountList.Sort(Function(x, y) x.FullyQualifiedName.CompareTo(y.FullyQualifiedName))
                     parentAppSettings.qbCOGSMedicalAccountList.Insert(0, qbNotSelectedAssetAcct)
                 End If
@@ -267,6 +267,9 @@ Public Class ProductItemMap
             End If
             'Occurs multiple times.  One for each comboBox in a cell
             cb.DrawMode = DrawMode.OwnerDrawFixed
+            ' The grid reuses its editing combo, so the handlers of an earlier edit are removed first.
+            RemoveHandler cb.DrawItem, AddressOf Cb_DrawItem
+            RemoveHandler cb.DropDownClosed, AddressOf Cb_DropDownClosed
             AddHandler cb.DrawItem, New DrawItemEventHandler(AddressOf Cb_DrawItem)
             AddHandler cb.DropDownClosed, New EventHandler(AddressOf Cb_DropDownClosed)
         End If

@@ -168,7 +168,7 @@ Public Class TaxItemMap
         noMatchItem.FullyQualifiedName = "<Not Selected>"
         ' add a blank for no selection default
         If parentAppSettings.qbSalesTaxItemList.Count = 1 Then
-        ElseIf parentAppSettings.qbSalesTaxItemList(0).FullyQualifiedName = noMatchItem.FullyQualifiedName Then
+        ElseIf parentAppSettings.qbSalesTaxItemList.Count > 0 AndAlso parentAppSettings.qbSalesTaxItemList(0).FullyQualifiedName = noMatchItem.FullyQualifiedName Then
         Else
             ' The sort runs before the insert so the placeholder stays at index 0 above the
             ' alphabetical items.
@@ -239,6 +239,9 @@ Public Class TaxItemMap
 
             ' OwnerDrawFixed is needed for DrawItem to be raised.
             cb.DrawMode = DrawMode.OwnerDrawFixed
+            ' The grid reuses its editing combo, so the handlers of an earlier edit are removed first.
+            RemoveHandler cb.DrawItem, AddressOf Cb_DrawItem
+            RemoveHandler cb.DropDownClosed, AddressOf Cb_DropDownClosed
             AddHandler cb.DrawItem, New System.Windows.Forms.DrawItemEventHandler(AddressOf Cb_DrawItem)
             AddHandler cb.DropDownClosed, New System.EventHandler(AddressOf Cb_DropDownClosed)
 
@@ -332,12 +335,12 @@ Public Class TaxItemMap
                         dgvTaxItemMap.CurrentCell = dgvTaxItemMap.Rows(row).Cells(meadowTaxItemIdx)
                         dgvTaxItemMap.BeginEdit(True)
                         isValid = False
-
+                        Exit For
                     Else
-
+                        ' An unmapped row is only noted; the checks below still run for it and
+                        ' the rows after it.
                         allItemsEntered = False
                     End If
-                    Exit For
                 End If
 
                 ' tax must be unique 
@@ -361,7 +364,7 @@ Public Class TaxItemMap
         Next
 
         ' Unmapped rows are saved only if the user answers Yes. No keeps the dialog open.
-        If Not allItemsEntered Then
+        If isValid And Not allItemsEntered Then
             Dim result As DialogResult = MessageBox.Show("Not all items have a QB Tax Item Selected" & vbLf & vbLf & "Are all entries correct?", "Entry Warning",
  MessageBoxButtons.YesNo,
  MessageBoxIcon.Warning)

@@ -1,7 +1,8 @@
 ' Stand-in for the QuickBooks Online service and the SDK classes that reach it (Intuit.Ipp.Core,
 ' .Security, .QueryFilter, .DataService). Each company (realm) is one JSON file, <realm>.json, in the
 ' folder given by ServiceContext.IppConfiguration.BaseUrl.Qbo. Queries, Add, Update, Delete,
-' FindById and GetPdf are answered from that file.
+' FindById and GetPdf are answered from that file. Add refuses, as the service does, a sales document
+' whose customer or line item is unknown, a bill whose vendor is unknown, and a vendor without a name.
 Imports System.Collections.ObjectModel
 Imports System.Globalization
 Imports System.IO
@@ -289,8 +290,16 @@ Namespace StandIns
                     txn.TotalAmtSpecified = True
                 End If
                 If TypeOf row Is SalesTransaction Then NameRef(DirectCast(row, SalesTransaction).CustomerRef, "Customer")
+                If TypeOf row Is SalesTransaction Then
+                    For Each detail In txn.Line.Select(Function(l) TryCast(l.AnyIntuitObject, SalesItemLineDetail)).Where(Function(d) d?.ItemRef IsNot Nothing)
+                        NameRef(detail.ItemRef, "Item")
+                    Next
+                End If
                 If TypeOf row Is Payment Then NameRef(DirectCast(row, Payment).CustomerRef, "Customer")
                 If TypeOf row Is Bill Then NameRef(DirectCast(row, Bill).VendorRef, "Vendor")
+            End If
+            If TypeOf row Is Vendor AndAlso String.IsNullOrWhiteSpace(DirectCast(row, Vendor).DisplayName) Then
+                Throw New System.Exception("Required param missing: Vendor DisplayName")
             End If
             TableOf(row).Add(row)
             Return Copy(row)
@@ -300,7 +309,7 @@ Namespace StandIns
             If reference Is Nothing OrElse Not String.IsNullOrEmpty(reference.name) Then Return
             Dim row = Table(tableName).Cast(Of IntuitEntity)().FirstOrDefault(Function(e) e.Id = reference.Value)
             If row Is Nothing Then Throw New System.Exception("Invalid Reference Id: " & tableName & " " & reference.Value)
-            reference.name = If(TryCast(row, Vendor)?.DisplayName, TryCast(row, Customer)?.FullyQualifiedName)
+            reference.name = If(TryCast(row, Vendor)?.DisplayName, If(TryCast(row, Customer)?.FullyQualifiedName, TryCast(row, Item)?.FullyQualifiedName))
         End Sub
 
         Public Function Update(entity As IEntity) As IEntity
