@@ -103,4 +103,28 @@ Public Class BillsTests
         Assert.Equal(day2, shop.SavedEntity().BillLastProcessed)
     End Sub
 
+    <Fact>
+    Public Sub PurchaseOrderWithoutVendor_StopsTheFetchAndPostsNothing()
+        shop.Meadow.Write("purchase-orders", {PurchaseOrder(501, day1, "North Farm"),
+                                              New With {.id = 502, .createdAt = day2.AddHours(19).ToString("yyyy-MM-dd'T'HH:mm:ss'Z'"), .vendor = CType(Nothing, Object)}})
+
+        Dim dialogs = shop.Click("btnProcessBills", "Bills processing is completed")
+
+        Assert.Equal(2, dialogs.Messages.Count)
+        Assert.Empty(Bills())
+        Assert.Equal(shop.Entity.BillLastProcessed, shop.SavedEntity().BillLastProcessed)
+    End Sub
+
+    <Fact>
+    Public Sub VendorAddRefused_TheBillIsNotPostedAndTheVendorNotLoggedAsAdded()
+        shop.Meadow.Write("purchase-orders", {PurchaseOrder(501, day1, "")})
+
+        Dim dialogs = shop.Click("btnProcessBills", "Bills processing is completed")
+
+        Assert.NotNull(dialogs.MessageContaining("Error adding Vendor"))
+        Assert.DoesNotContain("has been added to QuickBooks", shop.Program.Log())
+        Assert.Empty(Bills())
+        Assert.Equal(shop.Entity.BillLastProcessed, shop.SavedEntity().BillLastProcessed)
+    End Sub
+
 End Class

@@ -25,6 +25,13 @@ Public Class ReceiptsTests
         shop.Meadow.Write("order-returns", {Shop.OrderReturn(7, Noon(day2), "Cash", 32.55D, "Flower", 30D, 12D, Shop.SalesTax(2.55D))})
     End Sub
 
+    ''' <summary>Sets Main to process day1 alone.</summary>
+    Private Sub PickDay1(main As MainBehindLicence)
+        main.cbSingleDate.Checked = True
+        main.dtReceipts.Value = day1
+        main.dtReceipts.Checked = True
+    End Sub
+
     Private Function Invoices() As List(Of Invoice)
         Return shop.Qbo.Query(Of Invoice)("SELECT * FROM Invoice")
     End Function
@@ -91,14 +98,9 @@ Public Class ReceiptsTests
     <Fact>
     Public Sub SecondRunOfADay_AddsNoSecondInvoice()
         WriteTwoDays()
-        Dim singleDay = Sub(main As MainBehindLicence)
-                            main.cbSingleDate.Checked = True
-                            main.dtReceipts.Value = day1
-                            main.dtReceipts.Checked = True
-                        End Sub
-        shop.Click("btnProcessReceipts", "Invoice processing is completed", singleDay)
+        shop.Click("btnProcessReceipts", "Invoice processing is completed", AddressOf PickDay1)
 
-        shop.Click("btnProcessReceipts", "Invoice processing is completed", singleDay)
+        shop.Click("btnProcessReceipts", "Invoice processing is completed", AddressOf PickDay1)
 
         Assert.Equal({day1}, Invoices().Select(Function(i) i.TxnDate))
         Assert.Contains("already exists for " & day1.ToShortDateString & ". New Invoice is not added.", shop.Program.Log())
@@ -120,6 +122,64 @@ Public Class ReceiptsTests
             .Select(Function(l) CType(l.AnyIntuitObject, JournalEntryLineDetail)).ToList()
         Assert.Equal({"Debit " & shop.Ids("Inventory Asset"), "Credit " & shop.Ids("Cost of Goods Sold")},
                      lines.Select(Function(l) l.PostingType.ToString & " " & l.AccountRef.Value))
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceAddRefused_EachDayEndsBeforeItsPaymentsAndTheDateStays()
+        WriteTwoDays()
+        shop.Entity.QBReceiptCustomerItemID = "999"
+        shop.SaveSettings()
+
+        Dim dialogs = shop.Click("btnProcessReceipts", "Invoice processing is completed")
+
+        Assert.Equal(2, dialogs.Messages.Where(Function(m) m.Contains("while adding the Invoice")).Count())
+        Assert.Null(dialogs.MessageContaining("payment type"))
+        Assert.Empty(shop.Qbo.Query(Of Payment)("SELECT * FROM Payment"))
+        Assert.Equal(shop.Entity.ReceiptLastProcessed, shop.SavedEntity().ReceiptLastProcessed)
+    End Sub
+
+    <Fact>
+    Public Sub CreditMemoAddRefused_DayEndsThereAndTheDateStaysBeforeIt()
+        WriteTwoDays()
+        shop.Entity.PaymentItemXref.Single(Function(p) p.MeadowValue = "Cash").QBCMPaymentOffsetListID = "999"
+        shop.SaveSettings()
+
+        Dim dialogs = shop.Click("btnProcessReceipts", "Invoice processing is completed")
+
+        Assert.NotNull(dialogs.MessageContaining("Credit Memo"))
+        Assert.Equal({day1}, shop.Qbo.Query(Of JournalEntry)("SELECT * FROM JournalEntry").Select(Function(j) j.TxnDate))
+        Assert.Equal(day1, shop.SavedEntity().ReceiptLastProcessed)
+    End Sub
+
+    <Fact>
+    Public Sub ReturnsFetchFails_NothingIsPostedAndTheRunEndsWithErrors()
+        WriteTwoDays()
+        shop.Meadow.Write("order-returns", {New With {.id = 7, .createdAt = Noon(day2).ToString("yyyy-MM-dd'T'HH:mm:ss'Z'"), .refundTotal = "n/a"}})
+
+        Dim dialogs = shop.Click("btnProcessReceipts", "Invoice processing is completed with errors.")
+
+        Assert.NotNull(dialogs.MessageContaining("validation error(s)"))
+        Assert.Empty(Invoices())
+        Assert.Equal(shop.Entity.ReceiptLastProcessed, shop.SavedEntity().ReceiptLastProcessed)
+    End Sub
+
+    <Fact>
+    Public Sub SecondRunWithClassTracking_DocumentsWithoutClassOrReferenceAddNoDuplicates()
+        Dim classShop As New Shop(classTracking:=True)
+        classShop.Meadow.Write("orders", {
+            Shop.Order(1, Noon(day1), lines:={Shop.Line("Flower", 100D, 0D, 40D)}, payments:={Shop.Payment("Cash", 60D), Shop.Payment("Debit", 48.5D)}, taxes:={Shop.SalesTax(8.5D)})})
+        Dim customer As New ReferenceType With {.Value = classShop.Ids("Customer")}
+        classShop.Qbo.Add(New Invoice With {.CustomerRef = customer, .TxnDate = day1})
+        classShop.Qbo.Add(New Payment With {.CustomerRef = customer, .TxnDate = day1, .TotalAmt = 5D})
+        classShop.Qbo.Add(New JournalEntry With {.DocNumber = "Sales COGS", .TxnDate = day1, .Line = {New Line With {.Amount = 5D,
+            .DetailType = LineDetailTypeEnum.JournalEntryLineDetail, .AnyIntuitObject = New JournalEntryLineDetail With {.PostingType = PostingTypeEnum.Debit}}}})
+
+        classShop.Click("btnProcessReceipts", "Invoice processing is completed", AddressOf PickDay1)
+        classShop.Click("btnProcessReceipts", "Invoice processing is completed", AddressOf PickDay1)
+
+        Assert.Equal(2, classShop.Qbo.Query(Of Invoice)("SELECT * FROM Invoice").Count)
+        Assert.Equal({"Meadow Cash", "Meadow Debit"}, classShop.Qbo.Query(Of Payment)("SELECT * FROM Payment").Where(Function(p) p.PaymentRefNum IsNot Nothing).Select(Function(p) p.PaymentRefNum).OrderBy(Function(r) r))
+        Assert.Equal(2, classShop.Qbo.Query(Of JournalEntry)("SELECT * FROM JournalEntry").Count)
     End Sub
 
 End Class

@@ -72,13 +72,16 @@ Public Class SettingsTests
         File.Copy(strXMLAppSettingsFullFileName, Path.Combine(otherFolder, "Meadow2QBO.XML"))
         Dim dialogs = OpenSettings(Sub(settings, shown)
                                        ShowPage(settings, "General")
+                                       settings.txtLogRetention.Text = "abc"
+                                       settings.btnSave.PerformClick()
                                        settings.txtLogRetention.Text = "45"
                                        settings.btnSave.PerformClick()
                                        settings.txtSharedFolder.Text = otherFolder
                                    End Sub, Function(text) DialogResult.No)
 
         Assert.Equal(45, New AppClassHelper.AppSettings(shop.Program.Folder).LogFileRetention)
-        Assert.Equal({"Do you want to use the shared data found in the selected folder?"}, dialogs.Messages)
+        Assert.Equal({"Please correct the following validation issues:" & vbLf & vbLf & "Log Retention Days must be a positive integer.",
+                      "Do you want to use the shared data found in the selected folder?"}, dialogs.Messages)
     End Sub
 
     <Fact>
@@ -145,6 +148,7 @@ Public Class SettingsTests
 
         Assert.Contains("Meadow ID is required.", dialogs.MessageContaining("Do you want to save the changes with these validation issues"))
         Assert.True(partialEntity.PartialEntityData)
+        Assert.Equal(partialEntity.ReceiptLastProcessed, partialEntity.InvAdjustLastProcessed)
         Assert.Equal({"Green Leaf"}, New AppClassHelper.AppSettings(shop.Program.Folder).MeadowEntitySettings.Select(Function(e) e.EntityName))
     End Sub
 
@@ -256,6 +260,53 @@ Public Class SettingsTests
 
         Assert.Contains("Not all items have a QB Tax Item Selected", dialogs.Messages(0))
         Assert.Equal({"Excise-15.0-excise-True", Shop.SalesTaxKey}, shop.SavedEntity().TaxItemXref.Select(Function(t) t.MeadowValue).OrderBy(Function(k) k))
+    End Sub
+
+    <Fact>
+    Public Sub Save_AFailedWriteKeepsTheSavedFile()
+        appSettings.MeadowEntitySettings.Single().EntityName = "Green" & ChrW(1)
+
+        Assert.ThrowsAny(Of Exception)(Sub() appSettings.Save(strXMLAppSettingsFullFileName))
+
+        Assert.Equal("Green Leaf", shop.SavedEntity().EntityName)
+    End Sub
+
+    <Fact>
+    Public Sub MapForms_OpenForACompanyWithoutPaymentMethodsOrTaxItems()
+        For Each method In shop.Qbo.Query(Of PaymentMethod)("SELECT * FROM PaymentMethod")
+            shop.Qbo.Helper().Delete(shop.Qbo.Ticket(), method)
+        Next
+        Dim maps As New List(Of String)
+        OpenSettings(Sub(settings, shown)
+                         PickEntity(settings)
+                         OpenMap(settings, settings.lnkMapPayments)
+                         ' As loaded for a company without service items.
+                         settings.qbSalesTaxItemList.Clear()
+                         OpenMap(settings, settings.lnkMapTaxes)
+                     End Sub,
+                     otherForm:=Function(form)
+                                    maps.Add(form.Name)
+                                    Return DialogResult.Cancel
+                                End Function)
+
+        Assert.Equal({"PaymentItemMap", "TaxItemMap"}, maps)
+    End Sub
+
+    <Fact>
+    Public Sub MapTaxes_AnUnmappedRowDoesNotSkipTheDuplicateCheckOfLaterRows()
+        shop.Entity.TaxItemXref.Insert(0, New AppClassHelper.MeadowXref With {.MeadowValue = "City Tax-1.0-sales-False", .QBListID = ""})
+        shop.Entity.TaxItemXref.Add(New AppClassHelper.MeadowXref With {.MeadowValue = Shop.SalesTaxKey.ToLower, .QBListID = shop.Ids("Sales Tax")})
+        shop.SaveSettings()
+        Dim dialogs = OpenSettings(Sub(settings, shown)
+                                       PickEntity(settings)
+                                       OpenMap(settings, settings.lnkMapTaxes)
+                                   End Sub,
+                                   otherForm:=Function(form)
+                                                  CType(form, TaxItemMap).btnUpdate.PerformClick()
+                                                  Return DialogResult.Cancel
+                                              End Function)
+
+        Assert.Equal({"The Meadow Tax '" & Shop.SalesTaxKey.ToLower & "' is already in the cross reference table."}, dialogs.Messages)
     End Sub
 
 End Class

@@ -67,6 +67,19 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub Start_AFailureBeforeTheLoginIsShownAndCloses()
+        UseDataFolder()
+        File.WriteAllText(Global.Meadow2QBO.My.MySettings.Default.CommonDataFolder, "not a folder")
+        Using dialogs As New Dialogs(Function(dialog, text) DialogResult.OK)
+            Dim main As New Main
+            main.Show()
+            PumpUntil(Function() main.IsDisposed OrElse Not main.Visible)
+
+            Assert.StartsWith("Error starting the program:", dialogs.Messages.Single())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub About_ShowsTitleVersionAndCompany()
         Dim shop As New Shop
         Dim about As AboutBox1 = Nothing
