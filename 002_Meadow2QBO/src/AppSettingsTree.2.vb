@@ -283,8 +283,9 @@ Partial Public Class AppSettingsTree
             qbCashDropAccountList.Insert(1, acctNoDrop)
         End If
 
-        ' next the actual xref list variable
-        meadowCashDropXRefList = New List(Of MeadowXref)
+        ' next the actual xref list variable: the saved mappings of the entity picked in lbEntity,
+        ' which is bound to entitySettingsList, and none for a new entity.
+        meadowCashDropXRefList = If(lbEntity.SelectedIndex >= 0, entitySettingsList(lbEntity.SelectedIndex).CashDropXref, New List(Of MeadowXref))
 
 
         ' Keeping the new-row line on guarantees at least one row, which the empty-list branch

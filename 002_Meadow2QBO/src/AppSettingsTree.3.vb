@@ -26,7 +26,8 @@ Partial Public Class AppSettingsTree
             qbInvAdjustAccountList.Sort(Function(x, y) x.FullyQualifiedName.CompareTo(y.FullyQualifiedName))
         End If
         Dim blankAcct As Account = New Account() With {.Id = "", .FullyQualifiedName = "<None>"}
-        meadowInvAdjustXRefList = New List(Of MeadowXref)
+        ' As for the cash drop grid: the picked entity's saved mappings, none for a new entity.
+        meadowInvAdjustXRefList = If(lbEntity.SelectedIndex >= 0, entitySettingsList(lbEntity.SelectedIndex).InvAdjustXref, New List(Of MeadowXref))
         dgvInvAdjustXref.AllowUserToAddRows = True
         dgvInvAdjustXref.AllowUserToDeleteRows = True
 
@@ -54,9 +55,9 @@ Partial Public Class AppSettingsTree
                 If (String.IsNullOrEmpty(adjXRef.QBListID)) Then
                     dgvInvAdjustXref.Rows(rowIdx).Cells(qbInvAdjustReasonAcctIdx).Value = blankAcct.Id
                 Else
-                    ' The stored QBListID is matched against FullyQualifiedName, but the cell is
-                    ' given the matching account's Id, which is the combo's ValueMember.
-                    Dim qbAssetAccountQuery = From acct In qbInvAdjustAccountList Where acct.FullyQualifiedName = adjXRef.QBListID
+                    ' The stored QBListID is the account Id that the save took from the cell, the
+                    ' combo's ValueMember.
+                    Dim qbAssetAccountQuery = From acct In qbInvAdjustAccountList Where acct.Id = adjXRef.QBListID
                     ' Only a single match is used. Zero matches or duplicate names fall back to
                     ' the blank account.
                     If qbAssetAccountQuery.Count = 1 Then
