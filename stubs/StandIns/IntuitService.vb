@@ -289,8 +289,8 @@ Namespace StandIns
                     txn.TotalAmt = txn.Line.Where(Function(l) l.DetailType <> LineDetailTypeEnum.DescriptionOnly).Sum(Function(l) l.Amount)
                     txn.TotalAmtSpecified = True
                 End If
-                If TypeOf row Is SalesTransaction Then NameRef(DirectCast(row, SalesTransaction).CustomerRef, "Customer")
                 If TypeOf row Is SalesTransaction Then
+                    NameRef(DirectCast(row, SalesTransaction).CustomerRef, "Customer")
                     For Each detail In txn.Line.Select(Function(l) TryCast(l.AnyIntuitObject, SalesItemLineDetail)).Where(Function(d) d?.ItemRef IsNot Nothing)
                         NameRef(detail.ItemRef, "Item")
                     Next
