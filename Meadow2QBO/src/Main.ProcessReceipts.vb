@@ -11,7 +11,7 @@ Partial Public Class Main
                                            ByVal lastReceiptProcessDate As Date,
                                            ByVal _authTicketInfo As QBOnlineHelper.QBOnlineHelper.AuthTicketInfo,
                                            ByVal _qBOnlineHelper As QBOnlineHelper.QBOnlineHelper) As Task
-        Dim rq As Date = nextReceiptProcessDate
+        Dim receiptDate As Date = nextReceiptProcessDate
         Dim invoice As Intuit.Ipp.Data.Invoice = Nothing
         Dim created As Boolean = True
         Dim okToLink As Boolean = True
@@ -28,12 +28,9 @@ Partial Public Class Main
         Dim qboDebitTotal As Decimal = 0
         Dim salesDiscount As Decimal = 0
         Dim totalCOGS As Decimal = 0
-        Dim posDiscount As Decimal = 0
-        Dim posReturns As Decimal = 0
         'Has P and L account to use in JournalEntryLine Detail Account attribute
         Dim classList As New List(Of Intuit.Ipp.Data.Class)
         Dim plAccountList As New List(Of Intuit.Ipp.Data.Account)
-        Dim plAccountList1 As New List(Of Intuit.Ipp.Data.Account)
 
         ' The location comes from the current combo box selection, not from a parameter, so
         ' the selection must not change while this runs.
@@ -97,8 +94,8 @@ Partial Public Class Main
                     Dim companyName As String = ""
                     ' Here the company name is found by QBPathOrRealm, the same key as
                     ' the lookup above. A miss just leaves the label blank.
-                    Dim fornia = From x In appSettings.QBOFileInfoList Where x.QBPathOrRealm = ActiveQBORealmID
-                    If fornia.Count = 1 Then companyName = fornia.Single.QBCompanyname
+                    Dim activeFileInfo = From x In appSettings.QBOFileInfoList Where x.QBPathOrRealm = ActiveQBORealmID
+                    If activeFileInfo.Count = 1 Then companyName = activeFileInfo.Single.QBCompanyname
                     Me.lblQBFileStatus.ForeColor = Color.Green
                     Me.lblQBFileStatus.Text = companyName
                     Me.lblQBFileStatus.Refresh()
@@ -169,7 +166,7 @@ Partial Public Class Main
 
                     ' Both bounds are inclusive and compared as dates only. If the next date
                     ' is after the last date, nothing is posted.
-                    Do While rq.Date <= lastReceiptProcessDate.Date
+                    Do While receiptDate.Date <= lastReceiptProcessDate.Date
                         ' Per-day totals start from zero. qboDebitTotal is reset when the
                         ' invoice is built, and salesDiscount is carried across days.
                         reportTotalSales = 0
@@ -178,8 +175,8 @@ Partial Public Class Main
                         totalCOGS = 0
                         Dim recLineNumber As Integer = 0
 
-                        CommonMethod.LogEntry(logFile, "Processing " & Me.entity.EntityName & " Sales Receipt for " & rq.ToShortDateString, False)
-                        Me.lblStatus.Text = "Processing " & Me.entity.EntityName & " Sales Receipt for " & rq.ToShortDateString
+                        CommonMethod.LogEntry(logFile, "Processing " & Me.entity.EntityName & " Sales Receipt for " & receiptDate.ToShortDateString, False)
+                        Me.lblStatus.Text = "Processing " & Me.entity.EntityName & " Sales Receipt for " & receiptDate.ToShortDateString
                         Me.lblStatus.Refresh()
 
                         Dim currentTenderHead As String = ""
@@ -215,8 +212,8 @@ Partial Public Class Main
 
                         Try
 
-                            Dim createre As Boolean = False
-                            Dim reexistRef As String = ""
+                            Dim invoiceExists As Boolean = False
+                            Dim existingInvoiceId As String = ""
                             Dim docnumber As String = ""
                             ' These flags must start each day in their failing state. Only a
                             ' completed step sets them, and together they decide whether the
@@ -239,7 +236,7 @@ Partial Public Class Main
                                 If Not String.IsNullOrEmpty(_authTicketInfo.realmId) Then
                                     ' Existing invoices are found by receipt customer and
                                     ' transaction date. The date is sent as yyyy-MM-dd.
-                                    Dim invFil As String = "SELECT * FROM Invoice WHERE CustomerRef = '" & Me.entity.QBReceiptCustomerItemID & "' AND TxnDate = '" & rq.ToString("yyyy-MM-dd") & "'"
+                                    Dim invFil As String = "SELECT * FROM Invoice WHERE CustomerRef = '" & Me.entity.QBReceiptCustomerItemID & "' AND TxnDate = '" & receiptDate.ToString("yyyy-MM-dd") & "'"
                                     eList = _qBOnlineHelper.GetList(Of Intuit.Ipp.Data.Invoice)(invFil, _authTicketInfo, "")
                                     If eList.Count > 0 Then
                                         ' With class tracking on, only an invoice carrying
@@ -248,28 +245,28 @@ Partial Public Class Main
                                         ' date counts.
                                         If Me.classTrackingEnabled Then
                                             'Invoice has transaction class defined
-                                            For Each ino As Intuit.Ipp.Data.Invoice In eList
+                                            For Each existingInvoice As Intuit.Ipp.Data.Invoice In eList
                                                 ' In per-transaction mode the first matching invoice
                                                 ' is kept. In per-line mode the Exit For below
                                                 ' leaves only the line loop, so a later matching
-                                                ' invoice overwrites reexistRef and docnumber.
+                                                ' invoice overwrites existingInvoiceId and docnumber.
                                                 If Me.classTrackingPerTxn Then
-                                                    If DirectCast(ino, Intuit.Ipp.Data.SalesTransaction).ClassRef?.Value = txID Then
-                                                        createre = True
+                                                    If existingInvoice.ClassRef?.Value = txID Then
+                                                        invoiceExists = True
                                                         linked = True
-                                                        reexistRef = ino.Id
-                                                        docnumber = ino.DocNumber
+                                                        existingInvoiceId = existingInvoice.Id
+                                                        docnumber = existingInvoice.DocNumber
                                                         Exit For
                                                     End If
                                                 Else
                                                     'One of the Invoice's ItemDetail has the Class Name
-                                                    For Each line As Intuit.Ipp.Data.Line In ino.Line
+                                                    For Each line As Intuit.Ipp.Data.Line In existingInvoice.Line
                                                         If line.DetailType = Intuit.Ipp.Data.LineDetailTypeEnum.SalesItemLineDetail Then
                                                             If DirectCast(line.AnyIntuitObject, Intuit.Ipp.Data.SalesItemLineDetail).ClassRef?.Value = txID Then
-                                                                createre = True
+                                                                invoiceExists = True
                                                                 linked = True
-                                                                reexistRef = ino.Id
-                                                                docnumber = ino.DocNumber
+                                                                existingInvoiceId = existingInvoice.Id
+                                                                docnumber = existingInvoice.DocNumber
                                                                 Exit For
                                                             End If
                                                         End If
@@ -277,14 +274,14 @@ Partial Public Class Main
                                                 End If
                                             Next
                                         Else
-                                            createre = True
+                                            invoiceExists = True
                                             linked = True
-                                            reexistRef = eList(0).Id
+                                            existingInvoiceId = eList(0).Id
                                             docnumber = eList(0).DocNumber
                                         End If
                                     End If
                                 End If
-                            Catch goofyerror As Exception
+                            Catch ex As Exception
                                 ' A failed lookup ends the day before anything is posted twice, and the
                                 ' saved date stops here.
                                 okToLink = False
@@ -294,84 +291,77 @@ Partial Public Class Main
                             ' This block only builds the log message. It lists every matching
                             ' document number and uses "Invoices" when more than one matched,
                             ' for example "Invoices 1001, 1002".
-                            If createre = True Then
-                                Dim invExistss As String = ""
-                                Dim countos As Integer = 0
-                                For Each ajji As Intuit.Ipp.Data.Invoice In eList
+                            If invoiceExists = True Then
+                                Dim existingInvoiceNumbers As String = ""
+                                Dim existingInvoiceCount As Integer = 0
+                                For Each existingInvoice As Intuit.Ipp.Data.Invoice In eList
                                     If Me.classTrackingEnabled Then
                                         'Invoice has transaction class defined
                                         If Me.classTrackingPerTxn Then
-                                            If DirectCast(ajji, Intuit.Ipp.Data.SalesTransaction).ClassRef?.Value = txID Then
-                                                If Not String.IsNullOrEmpty(invExistss) Then
-                                                    invExistss += ", "
+                                            If existingInvoice.ClassRef?.Value = txID Then
+                                                If Not String.IsNullOrEmpty(existingInvoiceNumbers) Then
+                                                    existingInvoiceNumbers += ", "
                                                 End If
-                                                invExistss &= ajji.DocNumber
-                                                countos += 1
+                                                existingInvoiceNumbers &= existingInvoice.DocNumber
+                                                existingInvoiceCount += 1
                                             End If
                                         Else
                                             'One of the Invoice's ItemDetail has the Class Name
-                                            For Each line As Intuit.Ipp.Data.Line In ajji.Line
+                                            For Each line As Intuit.Ipp.Data.Line In existingInvoice.Line
                                                 If line.DetailType = Intuit.Ipp.Data.LineDetailTypeEnum.SalesItemLineDetail Then
                                                     If DirectCast(line.AnyIntuitObject, Intuit.Ipp.Data.SalesItemLineDetail).ClassRef?.Value = txID Then
-                                                        If Not String.IsNullOrEmpty(invExistss) Then
-                                                            invExistss += ", "
+                                                        If Not String.IsNullOrEmpty(existingInvoiceNumbers) Then
+                                                            existingInvoiceNumbers += ", "
                                                         End If
-                                                        invExistss &= ajji.DocNumber
-                                                        countos += 1
+                                                        existingInvoiceNumbers &= existingInvoice.DocNumber
+                                                        existingInvoiceCount += 1
                                                         Exit For
                                                     End If
                                                 End If
                                             Next
                                         End If
                                     Else
-                                        If Not String.IsNullOrEmpty(invExistss) Then
-                                            invExistss += ", "
+                                        If Not String.IsNullOrEmpty(existingInvoiceNumbers) Then
+                                            existingInvoiceNumbers += ", "
                                         End If
-                                        invExistss &= ajji.DocNumber
-                                        countos += 1
+                                        existingInvoiceNumbers &= existingInvoice.DocNumber
+                                        existingInvoiceCount += 1
                                     End If
                                 Next
-                                If countos > 1 Then
-                                    invExistss = "Invoices " & invExistss
+                                If existingInvoiceCount > 1 Then
+                                    existingInvoiceNumbers = "Invoices " & existingInvoiceNumbers
                                 Else
-                                    invExistss = "Invoice " & invExistss
+                                    existingInvoiceNumbers = "Invoice " & existingInvoiceNumbers
                                 End If
 
-                                CommonMethod.LogEntry(logFile, DirectCast(eList(0), Intuit.Ipp.Data.SalesTransaction).CustomerRef.name & " " & invExistss & " already exists for " & rq.ToShortDateString & ". New Invoice is not added.", False)
+                                CommonMethod.LogEntry(logFile, eList(0).CustomerRef.name & " " & existingInvoiceNumbers & " already exists for " & receiptDate.ToShortDateString & ". New Invoice is not added.", False)
                             End If
 
                             created = True
-                            Dim sLoc As String = demoLocation
-                            If String.IsNullOrEmpty(sLoc) Then sLoc = Me.entity.MeadowID
-
-                            Dim ProcessShowReturn As Boolean = False
-                            If Me.entity.ShowReturn IsNot Nothing Then
-                                ProcessShowReturn = Me.entity.ShowReturn
-                            End If
                             ' The Adult/Medical split is only pushed into classes or item
-                            ' names when the breakout is on. deptID, either "Class" or "Item",
-                            ' chooses which of the two.
-                            Dim GroupMedicalBy = 0
-                            Dim deptID As String = Me.entity.GroupAdultMedicalBy
+                            ' names when the breakout is on. adultMedicalGroupBy, either "Class" or
+                            ' "Item", chooses which of the two.
+                            Dim adultMedicalBreakout = 0
+                            Dim adultMedicalGroupBy As String = Me.entity.GroupAdultMedicalBy
                             If Me.entity.BreakoutAdultMedical IsNot Nothing AndAlso Me.entity.BreakoutAdultMedical Then
-                                GroupMedicalBy = 1
+                                adultMedicalBreakout = 1
                             End If
 
                             ' Sorting by Medical first keeps all Adult Use rows (Medical
                             ' False) ahead of all Medical Use rows. Each heading then forms
                             ' one contiguous run, which the subtotal logic below relies on to
                             ' emit exactly one subtotal per heading.
-                            Dim dtlList = From x In Me.meadowData.SalesSummaryList Where x.BusinessDay = rq
+                            Dim dtlList = From x In Me.meadowData.SalesSummaryList Where x.BusinessDay = receiptDate
                                           Order By x.Medical, x.ProductType
 
                             If dtlList.Count > 0 Then
                                 invoice = New Intuit.Ipp.Data.Invoice
-                                Dim linexes As New List(Of Intuit.Ipp.Data.Line)
+                                Dim invoiceLines As New List(Of Intuit.Ipp.Data.Line)
                                 qboDebitTotal = 0
                                 exists = False
-                                Dim customerReft As New Intuit.Ipp.Data.ReferenceType
-                                customerReft.Value = Me.entity.QBReceiptCustomerItemID
-                                invoice.CustomerRef = customerReft
+                                Dim customerRef As New Intuit.Ipp.Data.ReferenceType
+                                customerRef.Value = Me.entity.QBReceiptCustomerItemID
+                                invoice.CustomerRef = customerRef
 
                                 ' TxLineClassID carries the class onto individual lines. In
                                 ' per-transaction mode the class goes on the invoice header
@@ -386,9 +376,9 @@ Partial Public Class Main
                                 End If
                                 If classTrackingPerTxn Then
                                     If Not String.IsNullOrEmpty(Me.entity.QBClassID) Then
-                                        Dim refCl1 As New Intuit.Ipp.Data.ReferenceType
-                                        refCl1.Value = Me.entity.QBClassID
-                                        invoice.ClassRef = refCl1
+                                        Dim classRef As New Intuit.Ipp.Data.ReferenceType
+                                        classRef.Value = Me.entity.QBClassID
+                                        invoice.ClassRef = classRef
                                     End If
                                 ElseIf classTrackingPerLine Then
                                     If String.IsNullOrEmpty(Me.entity.QBClassID) Then
@@ -406,12 +396,10 @@ Partial Public Class Main
                                 End If
                                 ' The invoice is dated the business day being processed.
                                 ' TxnDateSpecified must be set for the date to be sent.
-                                invoice.TxnDate = rq.Date
+                                invoice.TxnDate = receiptDate.Date
                                 invoice.TxnDateSpecified = True
 
                                 'Add item lines
-                                Dim salesReturns As Decimal = 0
-                                Dim salesCOGS As Decimal = 0
                                 Dim posDiscounts As Decimal = 0
                                 Dim returnsTotal As Decimal = 0
 
@@ -441,10 +429,10 @@ Partial Public Class Main
                                     ' are written.
                                     If txLineTenderHead <> currentTenderHead Then
                                         'add subtotal line if different
-                                        If linexes.Count > 0 And Not String.IsNullOrEmpty(currentTenderHead) Then
+                                        If invoiceLines.Count > 0 And Not String.IsNullOrEmpty(currentTenderHead) Then
                                             recLineNumber += 1
                                             txLine = CreateTxnSubtotalLine(recLineNumber, currentTenderBreakout, currentTenderHead)
-                                            linexes.Add(txLine)
+                                            invoiceLines.Add(txLine)
                                         End If
                                         If Me.entity.BreakoutAdultMedical IsNot Nothing AndAlso Me.entity.BreakoutAdultMedical Then
                                             If SRec.Medical Then
@@ -464,7 +452,7 @@ Partial Public Class Main
                                         ' class full name>:<heading>", for example
                                         ' "Retail:Medical Use". If that class is not found as
                                         ' exactly one match, refID keeps TxLineClassID.
-                                        If GroupMedicalBy = 1 And deptID = "Class" Then
+                                        If adultMedicalBreakout = 1 And adultMedicalGroupBy = "Class" Then
                                             If String.IsNullOrEmpty(TxLineClassID) Then
                                                 txName = currentTenderHead
                                             Else
@@ -479,7 +467,7 @@ Partial Public Class Main
                                                             txName = classList(0).FullyQualifiedName & ":" & currentTenderHead
                                                         End If
                                                     End If
-                                                Catch goofyerror As Exception
+                                                Catch ex As Exception
                                                     txName = currentTenderHead
                                                 End Try
                                             End If
@@ -495,7 +483,7 @@ Partial Public Class Main
                                                         refID.Value = classList(0).Id
                                                     End If
                                                 End If
-                                            Catch goofyerror As Exception
+                                            Catch ex As Exception
                                             End Try
 
                                         End If
@@ -511,9 +499,9 @@ Partial Public Class Main
                                     ' looked up again by name. For Item grouping, the heading
                                     ' is appended first, for example "Flower" becomes "Flower
                                     ' Adult Use".
-                                    Dim txrefX = entity.ProductXref.Find(Function(p) p.MeadowValue = SRec.ProductType)
-                                    If Not txrefX Is Nothing Then
-                                        prodListID = txrefX.QBItemListID
+                                    Dim productXref = entity.ProductXref.Find(Function(p) p.MeadowValue = SRec.ProductType)
+                                    If Not productXref Is Nothing Then
+                                        prodListID = productXref.QBItemListID
                                         plItemList = New List(Of Intuit.Ipp.Data.Item)
                                         pItem = New Intuit.Ipp.Data.Item
                                         Try
@@ -525,10 +513,10 @@ Partial Public Class Main
                                                     prodXref = plItemList(0).FullyQualifiedName
                                                 End If
                                             End If
-                                        Catch goof_error As Exception
+                                        Catch ex As Exception
                                         End Try
                                     End If
-                                    If GroupMedicalBy = 1 And deptID = "Item" Then
+                                    If adultMedicalBreakout = 1 And adultMedicalGroupBy = "Item" Then
                                         prodXref &= " " & currentTenderHead
                                     End If
 
@@ -545,7 +533,7 @@ Partial Public Class Main
                                                 'FQN was not found as QB Item; fail it
                                                 created = False
                                                 okToLink = False
-                                                CommonMethod.LogEntry(logErrorFile, Me.entity.EntityName & " Invoice for " & rq.ToShortDateString, True)
+                                                CommonMethod.LogEntry(logErrorFile, Me.entity.EntityName & " Invoice for " & receiptDate.ToShortDateString, True)
                                                 CommonMethod.LogEntry(logErrorFile, "Product Type '" & prodXref & "' is not set up as a QuickBooks Item.", True)
                                                 CommonMethod.LogEntry(logFile, "Product Type '" & prodXref & "' is not set up as a QuickBooks Item.", True)
                                             Else
@@ -553,11 +541,11 @@ Partial Public Class Main
                                                 pItem = plItemList(0)
                                             End If
                                         End If
-                                    Catch goof_error As Exception
+                                    Catch ex As Exception
                                         'Invoice cannot be created because FQN is not QB Item
                                         created = False
                                         okToLink = False
-                                        CommonMethod.LogEntry(logErrorFile, Me.entity.EntityName & " Invoice for " & rq.ToShortDateString, True)
+                                        CommonMethod.LogEntry(logErrorFile, Me.entity.EntityName & " Invoice for " & receiptDate.ToShortDateString, True)
                                         CommonMethod.LogEntry(logErrorFile, "Meadow Product Type '" & SRec.ProductType & "' is not set up as a QuickBooks Item.", True)
                                         CommonMethod.LogEntry(logFile, "Meadow Product Type '" & SRec.ProductType & "' is not set up as a QuickBooks Item.", True)
                                     End Try
@@ -583,7 +571,7 @@ Partial Public Class Main
                                     End If
 
                                     'Add conditional transaction sales item line
-                                    If txLine.Amount <> 0 Then linexes.Add(txLine)
+                                    If txLine.Amount <> 0 Then invoiceLines.Add(txLine)
 
                                     returnsTotal += SRec.TxnReturns
                                     ordRetList = UpdateDiscountsReturnsList(ordRetList, currentTenderHead, SRec.TxnReturns)
@@ -602,28 +590,28 @@ Partial Public Class Main
                                 ' linked stays False unless an invoice already existed, and
                                 ' journalPosted stays False, so the saved date does not move.
                                 If Not created Then
-                                    CommonMethod.LogEntry(logErrorFile, Me.entity.EntityName & " Sales Receipt for " & rq.ToShortDateString, True)
+                                    CommonMethod.LogEntry(logErrorFile, Me.entity.EntityName & " Sales Receipt for " & receiptDate.ToShortDateString, True)
                                     CommonMethod.LogEntry(logErrorFile, "Sales Receipt was not created", True)
                                     CommonMethod.LogEntry(logFile, "Invoice was not created", True)
                                 Else
 
                                     'add subtotal line if different
-                                    If linexes.Count > 0 And Not String.IsNullOrEmpty(currentTenderHead) Then
+                                    If invoiceLines.Count > 0 And Not String.IsNullOrEmpty(currentTenderHead) Then
                                         recLineNumber += 1
                                         txLine = CreateTxnSubtotalLine(recLineNumber, currentTenderBreakout, currentTenderHead)
-                                        linexes.Add(txLine)
+                                        invoiceLines.Add(txLine)
                                     End If
 
                                     'Add total Sales line
-                                    If linexes.Count > 0 Then
+                                    If invoiceLines.Count > 0 Then
                                         recLineNumber += 1
                                         ' The Total Sales line is a subtotal of the lines
                                         ' above it, in the same way as the group subtotals.
                                         txLine = CreateTxnSubtotalLine(recLineNumber, CDec(reportTotalSales.ToString("C2")), "Total Sales")
-                                        linexes.Add(txLine)
+                                        invoiceLines.Add(txLine)
                                     End If
 
-                                    Dim paySummaries = From x In Me.meadowData.PaymentSummaryList Where x.ReceiptDate = rq
+                                    Dim paySummaries = From x In Me.meadowData.PaymentSummaryList Where x.ReceiptDate = receiptDate
                                     ' Exactly one payment summary must exist for the day. Zero
                                     ' or several go to the error branch at the end, and
                                     ' nothing is posted.
@@ -645,7 +633,7 @@ Partial Public Class Main
                                             recLineNumber += 1
                                             txLine = CreateTxnSalesItemLine(Me.entity.QBFeesItemID, Math.Round(paySummaries.Single.PayTypeFees, 2), TxLineClassID, recLineNumber, "")
                                             'Add conditional transaction sales item line
-                                            If txLine.Amount <> 0 Then linexes.Add(txLine)
+                                            If txLine.Amount <> 0 Then invoiceLines.Add(txLine)
                                             reportTotalSales += txLine.Amount
                                             netPayments += txLine.Amount
                                         End If
@@ -674,9 +662,9 @@ Partial Public Class Main
                                                                 prodXref = discItemList(0).FullyQualifiedName
                                                             End If
                                                         End If
-                                                    Catch goof_error As Exception
+                                                    Catch ex As Exception
                                                     End Try
-                                                    If GroupMedicalBy = 1 And deptID = "Item" Then
+                                                    If adultMedicalBreakout = 1 And adultMedicalGroupBy = "Item" Then
                                                         prodXref &= " " & ordDisc.MeadowValue
                                                     End If
                                                     discItemList = New List(Of Intuit.Ipp.Data.Item)
@@ -692,22 +680,22 @@ Partial Public Class Main
                                                                 'FQN was not found as QB Item; fail it
                                                                 created = False
                                                                 okToLink = False
-                                                                CommonMethod.LogEntry(logErrorFile, Me.entity.EntityName & " Invoice for " & rq.ToShortDateString, True)
+                                                                CommonMethod.LogEntry(logErrorFile, Me.entity.EntityName & " Invoice for " & receiptDate.ToShortDateString, True)
                                                                 CommonMethod.LogEntry(logErrorFile, "Discount Item '" & prodXref & "' is not a QuickBooks Item.", True)
                                                             Else
                                                                 'we have an Item object
                                                                 prodListID = discItemList(0).Id
                                                             End If
                                                         End If
-                                                    Catch goof_error As Exception
+                                                    Catch ex As Exception
                                                         'Invoice cannot be created because FQN is not QB Item
                                                         created = False
                                                         okToLink = False
-                                                        CommonMethod.LogEntry(logErrorFile, Me.entity.EntityName & " Invoice for " & rq.ToShortDateString, True)
+                                                        CommonMethod.LogEntry(logErrorFile, Me.entity.EntityName & " Invoice for " & receiptDate.ToShortDateString, True)
                                                         CommonMethod.LogEntry(logErrorFile, "Discount Item '" & prodXref & "' is not a QuickBooks Item.", True)
                                                     End Try
 
-                                                    If GroupMedicalBy = 1 And deptID = "Class" Then
+                                                    If adultMedicalBreakout = 1 And adultMedicalGroupBy = "Class" Then
                                                         If String.IsNullOrEmpty(TxLineClassID) Then
                                                             txName = ordDisc.MeadowValue
                                                         Else
@@ -722,7 +710,7 @@ Partial Public Class Main
                                                                         txName = classList(0).FullyQualifiedName & ":" & ordDisc.MeadowValue
                                                                     End If
                                                                 End If
-                                                            Catch goofyerror As Exception
+                                                            Catch ex As Exception
                                                                 txName = ordDisc.MeadowValue
                                                             End Try
                                                         End If
@@ -736,14 +724,14 @@ Partial Public Class Main
                                                                     refID.Value = classList(0).Id
                                                                 End If
                                                             End If
-                                                        Catch goofyerror As Exception
+                                                        Catch ex As Exception
                                                         End Try
                                                     End If
                                                     'Create the discount sales line to invoice
                                                     If entity.ShowDiscount IsNot Nothing AndAlso entity.ShowDiscount Then
                                                         recLineNumber += 1
                                                         txLine = CreateTxnSalesItemLine(prodListID, Math.Round(-ordDisc.Amount.GetValueOrDefault, 2), refID.Value, recLineNumber, ordDisc.MeadowValue & " Discounts")
-                                                        linexes.Add(txLine)
+                                                        invoiceLines.Add(txLine)
                                                         netPayments += txLine.Amount
                                                     End If
                                                 End If
@@ -755,10 +743,10 @@ Partial Public Class Main
                                             ' Credits are stored as positive amounts and posted
                                             ' as negative lines. For example, 15.00 of credits
                                             ' becomes a -15.00 line.
-                                            Dim CINL As Decimal = CDbl(paySummaries.Single.Credits) * -1
-                                            txLine = CreateTxnSalesItemLine(Me.entity.QBCreditItemID, Math.Round(CINL, 2), TxLineClassID, recLineNumber, "")
+                                            Dim creditAmount As Decimal = paySummaries.Single.Credits * -1
+                                            txLine = CreateTxnSalesItemLine(Me.entity.QBCreditItemID, Math.Round(creditAmount, 2), TxLineClassID, recLineNumber, "")
                                             'Add conditional transaction sales item line
-                                            If txLine.Amount <> 0 Then linexes.Add(txLine)
+                                            If txLine.Amount <> 0 Then invoiceLines.Add(txLine)
                                             reportTotalSales += txLine.Amount
                                             netPayments += txLine.Amount
                                         End If
@@ -767,7 +755,7 @@ Partial Public Class Main
                                             recLineNumber += 1
                                             txLine = CreateTxnSalesItemLine(entity.QBAdjustmentItemID, Math.Round(paySummaries.Single.Adjustments, 2), TxLineClassID, recLineNumber, "")
                                             'Add conditional transaction sales item line
-                                            If txLine.Amount <> 0 Then linexes.Add(txLine)
+                                            If txLine.Amount <> 0 Then invoiceLines.Add(txLine)
                                             reportTotalSales += txLine.Amount
                                             netPayments += txLine.Amount
                                         End If
@@ -775,10 +763,10 @@ Partial Public Class Main
                                         If paySummaries.Single.Loyalty <> 0 Then
                                             recLineNumber += 1
                                             ' Loyalty is negated the same way as credits.
-                                            Dim LINL As Decimal = CDbl(paySummaries.Single.Loyalty) * -1
-                                            txLine = CreateTxnSalesItemLine(entity.QBLoyaltyItemID, Math.Round(LINL, 2), TxLineClassID, recLineNumber, "")
+                                            Dim loyaltyAmount As Decimal = paySummaries.Single.Loyalty * -1
+                                            txLine = CreateTxnSalesItemLine(entity.QBLoyaltyItemID, Math.Round(loyaltyAmount, 2), TxLineClassID, recLineNumber, "")
                                             'Add conditional transaction sales item line
-                                            If txLine.Amount <> 0 Then linexes.Add(txLine)
+                                            If txLine.Amount <> 0 Then invoiceLines.Add(txLine)
                                             reportTotalSales += txLine.Amount
                                             netPayments += txLine.Amount
                                         End If
@@ -787,12 +775,12 @@ Partial Public Class Main
                                             'sort by tender type
                                             ordRetList.Sort(Function(x, y) x.MeadowValue.CompareTo(y.MeadowValue))
 
-                                            For Each ordDisc In ordRetList
+                                            For Each ordRet In ordRetList
                                                 'Create Sales Return line
                                                 txName = ""
                                                 refID = New Intuit.Ipp.Data.ReferenceType
                                                 refID.Value = TxLineClassID
-                                                If ordDisc.Amount <> 0 Then
+                                                If ordRet.Amount <> 0 Then
                                                     phyProdType = "Returns"
                                                     prodXref = ""
                                                     prodListID = entity.QBReturnItemID
@@ -807,10 +795,10 @@ Partial Public Class Main
                                                                 prodXref = retItemList(0).FullyQualifiedName
                                                             End If
                                                         End If
-                                                    Catch goof_error As Exception
+                                                    Catch ex As Exception
                                                     End Try
-                                                    If GroupMedicalBy = 1 And deptID = "Item" Then
-                                                        prodXref &= " " & ordDisc.MeadowValue
+                                                    If adultMedicalBreakout = 1 And adultMedicalGroupBy = "Item" Then
+                                                        prodXref &= " " & ordRet.MeadowValue
                                                     End If
                                                     retItemList = New List(Of Intuit.Ipp.Data.Item)
                                                     retItem = New Intuit.Ipp.Data.Item
@@ -822,24 +810,24 @@ Partial Public Class Main
                                                                 'FQN was not found as QB Item; fail it
                                                                 created = False
                                                                 okToLink = False
-                                                                CommonMethod.LogEntry(logErrorFile, Me.entity.EntityName & " Invoice for " & rq.ToShortDateString, True)
+                                                                CommonMethod.LogEntry(logErrorFile, Me.entity.EntityName & " Invoice for " & receiptDate.ToShortDateString, True)
                                                                 CommonMethod.LogEntry(logErrorFile, "Return Item '" & prodXref & "' is not a QuickBooks Item.", True)
                                                             Else
                                                                 'we have an Item object
                                                                 prodListID = retItemList(0).Id
                                                             End If
                                                         End If
-                                                    Catch goof_error As Exception
+                                                    Catch ex As Exception
                                                         'Invoice cannot be created because FQN is not QB Item
                                                         created = False
                                                         okToLink = False
-                                                        CommonMethod.LogEntry(logErrorFile, Me.entity.EntityName & " Invoice for " & rq.ToShortDateString, True)
+                                                        CommonMethod.LogEntry(logErrorFile, Me.entity.EntityName & " Invoice for " & receiptDate.ToShortDateString, True)
                                                         CommonMethod.LogEntry(logErrorFile, "Return Item '" & prodXref & "' is not a QuickBooks Item.", True)
                                                     End Try
 
-                                                    If GroupMedicalBy = 1 And deptID = "Class" Then
+                                                    If adultMedicalBreakout = 1 And adultMedicalGroupBy = "Class" Then
                                                         If String.IsNullOrEmpty(TxLineClassID) Then
-                                                            txName = ordDisc.MeadowValue
+                                                            txName = ordRet.MeadowValue
                                                         Else
                                                             classList = New List(Of Intuit.Ipp.Data.Class)
                                                             Try
@@ -847,13 +835,13 @@ Partial Public Class Main
                                                                     Dim fQBClass As String = "SELECT * FROM Class WHERE Id = '" & TxLineClassID & "'"
                                                                     classList = _qBOnlineHelper.GetList(Of Intuit.Ipp.Data.Class)(fQBClass, _authTicketInfo, "Class")
                                                                     If classList.Count <> 1 Then
-                                                                        txName = ordDisc.MeadowValue
+                                                                        txName = ordRet.MeadowValue
                                                                     Else
-                                                                        txName = classList(0).FullyQualifiedName & ":" & ordDisc.MeadowValue
+                                                                        txName = classList(0).FullyQualifiedName & ":" & ordRet.MeadowValue
                                                                     End If
                                                                 End If
-                                                            Catch goofyerror As Exception
-                                                                txName = ordDisc.MeadowValue
+                                                            Catch ex As Exception
+                                                                txName = ordRet.MeadowValue
                                                             End Try
                                                         End If
                                                         classList = New List(Of Intuit.Ipp.Data.Class)
@@ -866,7 +854,7 @@ Partial Public Class Main
                                                                     refID.Value = classList(0).Id
                                                                 End If
                                                             End If
-                                                        Catch goofyerror As Exception
+                                                        Catch ex As Exception
                                                         End Try
                                                     End If
                                                     'Create the return sales line to invoice
@@ -874,10 +862,10 @@ Partial Public Class Main
                                                     ' Returns are posted as negative lines per heading
                                                     ' and, unlike discounts, count toward both
                                                     ' reportTotalSales and netPayments.
-                                                    txLine = CreateTxnSalesItemLine(prodListID, Math.Round(-ordDisc.Amount.GetValueOrDefault, 2), refID.Value, recLineNumber, ordDisc.MeadowValue & " Returns")
+                                                    txLine = CreateTxnSalesItemLine(prodListID, Math.Round(-ordRet.Amount.GetValueOrDefault, 2), refID.Value, recLineNumber, ordRet.MeadowValue & " Returns")
 
                                                     'Add conditional transaction sales item line
-                                                    If txLine.Amount <> 0 Then linexes.Add(txLine)
+                                                    If txLine.Amount <> 0 Then invoiceLines.Add(txLine)
                                                     reportTotalSales += txLine.Amount
                                                     netPayments += txLine.Amount
                                                 End If
@@ -886,12 +874,12 @@ Partial Public Class Main
 
                                         ' Each nonzero tax amount becomes its own line, using
                                         ' the tax entry's QBListID as the item.
-                                        For Each Tx In paySummaries.Single.TaxList
-                                            If Tx.Amount <> 0 Then
+                                        For Each tax In paySummaries.Single.TaxList
+                                            If tax.Amount <> 0 Then
                                                 recLineNumber += 1
-                                                txLine = CreateTxnSalesItemLine(Tx.QBListID, Math.Round(Tx.Amount.GetValueOrDefault, 2), TxLineClassID, recLineNumber, Tx.MeadowValue)
+                                                txLine = CreateTxnSalesItemLine(tax.QBListID, Math.Round(tax.Amount.GetValueOrDefault, 2), TxLineClassID, recLineNumber, tax.MeadowValue)
                                                 'Add conditional transaction sales item line
-                                                If txLine.Amount <> 0 Then linexes.Add(txLine)
+                                                If txLine.Amount <> 0 Then invoiceLines.Add(txLine)
                                                 reportTotalSales += txLine.Amount
                                                 netPayments += txLine.Amount
                                             End If
@@ -915,35 +903,35 @@ Partial Public Class Main
                                         Dim openBalance = netPayments <> 0
                                         'if payments are negative or do not match the sales, add an adjustment line
                                         If totalPayments < 0 OrElse openBalance Then
-                                            If linexes.Count > 0 Then
+                                            If invoiceLines.Count > 0 Then
                                                 'Use the Total Sales Offset item
                                                 If totalPayments < 0 Then
                                                     recLineNumber += 1
-                                                    Dim detaiL As String = "Sales Adjustment for Negative Payment"
+                                                    Dim lineDescription As String = "Sales Adjustment for Negative Payment"
 
                                                     ' With negative total payments, this line is sized
                                                     ' so that netPayments ends equal to -totalPayments.
                                                     ' For example, 50.00 of lines and -20.00 of payments
                                                     ' give netPayments 70.00, so the line is 20.00 -
                                                     ' 70.00 = -50.00 and netPayments becomes 20.00.
-                                                    txLine = CreateTxnSalesItemLine(entity.QBTotalSalesOffsetItemID, -totalPayments - netPayments, TxLineClassID, recLineNumber, detaiL)
+                                                    txLine = CreateTxnSalesItemLine(entity.QBTotalSalesOffsetItemID, -totalPayments - netPayments, TxLineClassID, recLineNumber, lineDescription)
                                                     'Add conditional transaction sales item line
-                                                    If txLine.Amount <> 0 Then linexes.Add(txLine)
+                                                    If txLine.Amount <> 0 Then invoiceLines.Add(txLine)
 
                                                     reportTotalSales += txLine.Amount
                                                     netPayments += txLine.Amount
                                                 Else
                                                     recLineNumber += 1
-                                                    Dim detaiL As String = "Total Sales Adjustment"
+                                                    Dim lineDescription As String = "Total Sales Adjustment"
 
                                                     ' The offset is the negative of the open balance. In
                                                     ' the 100.00 + 8.00 - 105.00 case, a -3.00 line
                                                     ' brings netPayments to zero. The adjustment is only
                                                     ' added when the invoice already has at least one
                                                     ' line.
-                                                    txLine = CreateTxnSalesItemLine(entity.QBTotalSalesOffsetItemID, -netPayments, TxLineClassID, recLineNumber, detaiL)
+                                                    txLine = CreateTxnSalesItemLine(entity.QBTotalSalesOffsetItemID, -netPayments, TxLineClassID, recLineNumber, lineDescription)
                                                     'Add conditional transaction sales item line
-                                                    If txLine.Amount <> 0 Then linexes.Add(txLine)
+                                                    If txLine.Amount <> 0 Then invoiceLines.Add(txLine)
 
                                                     reportTotalSales += txLine.Amount
                                                     netPayments += txLine.Amount
@@ -953,10 +941,10 @@ Partial Public Class Main
 
                                         ' The lines are assigned even for an existing invoice,
                                         ' but in that case they are never sent.
-                                        invoice.Line = linexes.ToArray
+                                        invoice.Line = invoiceLines.ToArray
                                         'push Invoice to QBO
-                                        If createre Then
-                                            invoice.Id = reexistRef
+                                        If invoiceExists Then
+                                            invoice.Id = existingInvoiceId
                                             invoice.DocNumber = docnumber
                                         Else
                                             Try
@@ -976,7 +964,7 @@ Partial Public Class Main
                                                     errmsg &= vbLf & vbLf & "Inner Exception " & ex.InnerException.Message
                                                 End If
                                                 MessageBox.Show(errmsg, "File Selection", MessageBoxButtons.OK)
-                                                rq = rq.AddDays(1)
+                                                receiptDate = receiptDate.AddDays(1)
                                                 okToLink = False
                                                 ' The day ends here, before its payments and COGS entry,
                                                 ' and the saved date does not move.
@@ -1009,7 +997,7 @@ Partial Public Class Main
                                                 'delete duplicate payments linked to the invoice
                                                 Try
                                                     If Not String.IsNullOrEmpty(_authTicketInfo.realmId) Then
-                                                        Dim payFilter As String = "SELECT * FROM Payment WHERE CustomerRef = '" & Me.entity.QBReceiptCustomerItemID & "' AND TxnDate = '" & rq.ToString("yyyy-MM-dd") & "'"
+                                                        Dim payFilter As String = "SELECT * FROM Payment WHERE CustomerRef = '" & Me.entity.QBReceiptCustomerItemID & "' AND TxnDate = '" & receiptDate.ToString("yyyy-MM-dd") & "'"
                                                         existsReceipt = _qBOnlineHelper.GetList(Of Intuit.Ipp.Data.Payment)(payFilter, _authTicketInfo, "")
                                                         If existsReceipt.Count > 0 Then
                                                             For Each fReceipt As Intuit.Ipp.Data.Payment In existsReceipt
@@ -1027,33 +1015,33 @@ Partial Public Class Main
                                                                        fReceipt.PaymentRefNum?.ToUpper = payInvVal.ToUpper Then
                                                                         For Each pline As Intuit.Ipp.Data.Line In fReceipt.Line
                                                                             If pline.DetailType = Intuit.Ipp.Data.LineDetailTypeEnum.PaymentLineDetail Then
-                                                                                For Each ajii As Intuit.Ipp.Data.LinkedTxn In pline.LinkedTxn
+                                                                                For Each linkedTxn As Intuit.Ipp.Data.LinkedTxn In pline.LinkedTxn
                                                                                     ' Only a payment already linked to this day's
                                                                                     ' invoice is deleted. A matching payment linked to
                                                                                     ' some other invoice stays in place.
-                                                                                    If ajii.TxnId = invoice.Id Then
+                                                                                    If linkedTxn.TxnId = invoice.Id Then
                                                                                         'Delete the Payment linked to the Invoice
                                                                                         Try
                                                                                             If Not String.IsNullOrEmpty(_authTicketInfo.realmId) Then
                                                                                                 fReceipt = _qBOnlineHelper.Delete(Of Intuit.Ipp.Data.Payment)(_authTicketInfo, fReceipt)
-                                                                                                Dim prevsales As String = payInvVal & " payment for " & fReceipt.TotalAmt.ToString("C2") & " deleted."
-                                                                                                CommonMethod.LogEntry(logFile, prevsales, False)
+                                                                                                Dim logMessage As String = payInvVal & " payment for " & fReceipt.TotalAmt.ToString("C2") & " deleted."
+                                                                                                CommonMethod.LogEntry(logFile, logMessage, False)
                                                                                                 ' This leaves only the linked-transaction loop. The
                                                                                                 ' Exit For after it stops at the first
                                                                                                 ' PaymentLineDetail line of that payment.
                                                                                                 Exit For
                                                                                             End If
                                                                                         Catch ex As Exception
-                                                                                            Dim prevsales As String = "Exception error deleting Invoice payment. See logs for more information."
-                                                                                            CommonMethod.LogEntry(logFile, prevsales, False)
+                                                                                            Dim logMessage As String = "Exception error deleting Invoice payment. See logs for more information."
+                                                                                            CommonMethod.LogEntry(logFile, logMessage, False)
                                                                                             'Log this error
-                                                                                            prevsales = "Exception error deleting Invoice payment." & vbLf & vbLf & ex.Message
+                                                                                            logMessage = "Exception error deleting Invoice payment." & vbLf & vbLf & ex.Message
                                                                                             If Not ex.InnerException Is Nothing AndAlso Not String.IsNullOrEmpty(ex.InnerException.Message) Then
-                                                                                                prevsales &= vbLf & vbLf & "Inner Exception: " & ex.InnerException.Message
+                                                                                                logMessage &= vbLf & vbLf & "Inner Exception: " & ex.InnerException.Message
                                                                                             End If
-                                                                                            MessageBox.Show(prevsales, "Exception Error", MessageBoxButtons.OK)
-                                                                                            CommonMethod.LogEntry(logFile, prevsales, False)
-                                                                                            CommonMethod.LogEntry(logErrorFile, prevsales, True)
+                                                                                            MessageBox.Show(logMessage, "Exception Error", MessageBoxButtons.OK)
+                                                                                            CommonMethod.LogEntry(logFile, logMessage, False)
+                                                                                            CommonMethod.LogEntry(logErrorFile, logMessage, True)
                                                                                         End Try
                                                                                     End If
 
@@ -1066,7 +1054,7 @@ Partial Public Class Main
                                                             Next
                                                         End If
                                                     End If
-                                                Catch goofyerror As Exception
+                                                Catch ex As Exception
                                                     okToLink = False
                                                     Throw
                                                 End Try
@@ -1076,7 +1064,7 @@ Partial Public Class Main
                                                 ' old one was deleted. Rerunning a day replaces the
                                                 ' day's payments rather than skipping them.
                                                 If Not payExists Then
-                                                    Dim payReceipt As Intuit.Ipp.Data.Payment = CreatePayment(invoice.Id, Me.entity.QBReceiptCustomerItemID, payment, rq, netSalesCredit)
+                                                    Dim payReceipt As Intuit.Ipp.Data.Payment = CreatePayment(invoice.Id, Me.entity.QBReceiptCustomerItemID, payment, receiptDate, netSalesCredit)
                                                     Try
                                                         If Not String.IsNullOrEmpty(_authTicketInfo.realmId) Then
                                                             payReceipt = _qBOnlineHelper.Add(Of Intuit.Ipp.Data.Payment)(_authTicketInfo, payReceipt)
@@ -1101,7 +1089,7 @@ Partial Public Class Main
                                                 Dim existsCreditMemo As New List(Of Intuit.Ipp.Data.CreditMemo)
                                                 Try
                                                     If Not String.IsNullOrEmpty(_authTicketInfo.realmId) Then
-                                                        Dim creditFilter As String = "SELECT * FROM CreditMemo WHERE CustomerRef = '" & Me.entity.QBReceiptCustomerItemID & "' AND TxnDate = '" & rq.ToString("yyyy-MM-dd") & "'"
+                                                        Dim creditFilter As String = "SELECT * FROM CreditMemo WHERE CustomerRef = '" & Me.entity.QBReceiptCustomerItemID & "' AND TxnDate = '" & receiptDate.ToString("yyyy-MM-dd") & "'"
                                                         existsCreditMemo = _qBOnlineHelper.GetList(Of Intuit.Ipp.Data.CreditMemo)(creditFilter, _authTicketInfo, "")
                                                         ' Any credit memo for this customer and date with a
                                                         ' line whose class equals the location class counts
@@ -1122,20 +1110,20 @@ Partial Public Class Main
                                                             Next
                                                         End If
                                                     End If
-                                                Catch goofyerror As Exception
+                                                Catch ex As Exception
                                                     okToLink = False
                                                     Throw
                                                 End Try
                                                 If Not payExists Then
 
-                                                    Dim creditReceipt As Intuit.Ipp.Data.CreditMemo = CreateCreditMemo(invoice, payment, Me.entity.QBReceiptCustomerItemID, rq, netSalesCredit, TxLineClassID, Me.entity.QBClassID)
+                                                    Dim creditReceipt As Intuit.Ipp.Data.CreditMemo = CreateCreditMemo(invoice, payment, Me.entity.QBReceiptCustomerItemID, receiptDate, netSalesCredit, TxLineClassID, Me.entity.QBClassID)
                                                     Try
                                                         If Not String.IsNullOrEmpty(_authTicketInfo.realmId) Then
                                                             creditReceipt = _qBOnlineHelper.Add(Of Intuit.Ipp.Data.CreditMemo)(_authTicketInfo, creditReceipt)
                                                             CommonMethod.LogEntry(logFile, "Credit Memo For negative Meadow payment type '" & payment.MeadowValue & "' added. Negative cash amount " & netSalesCredit.ToString("C2"), False)
                                                         End If
                                                     Catch ex As Exception
-                                                        rq = rq.AddDays(1)
+                                                        receiptDate = receiptDate.AddDays(1)
                                                         Dim errmsg As String
                                                         errmsg = "There was an Error accessing QuickBooks Online while adding negative Meadow payment type '" & payment.MeadowValue & "' Credit Memo" & vbLf & vbLf & ex.Message
                                                         If Not ex.InnerException Is Nothing AndAlso Not String.IsNullOrEmpty(ex.InnerException.Message) Then
@@ -1161,7 +1149,7 @@ Partial Public Class Main
                                                     ' "Sales COGS" and the date. With class tracking on,
                                                     ' one of its lines must also carry the location
                                                     ' class.
-                                                    Dim cogsFilter As String = "SELECT * FROM JournalEntry WHERE DocNumber = 'Sales COGS' AND TxnDate = '" & rq.ToString("yyyy-MM-dd") & "'"
+                                                    Dim cogsFilter As String = "SELECT * FROM JournalEntry WHERE DocNumber = 'Sales COGS' AND TxnDate = '" & receiptDate.ToString("yyyy-MM-dd") & "'"
                                                     existsJournal = _qBOnlineHelper.GetList(Of Intuit.Ipp.Data.JournalEntry)(cogsFilter, _authTicketInfo, "")
                                                     If existsJournal.Count > 0 Then
                                                         If Me.classTrackingEnabled Then
@@ -1183,7 +1171,7 @@ Partial Public Class Main
                                                         End If
                                                     End If
                                                 End If
-                                            Catch goofyerror As Exception
+                                            Catch ex As Exception
                                                 okToLink = False
                                                 Throw
                                             End Try
@@ -1195,21 +1183,20 @@ Partial Public Class Main
                                                 journalPosted = True
                                             Else
                                                 If cogsExists Then
-                                                    CommonMethod.LogEntry(logFile, "COGS Journal Entry already exists for " & rq.ToShortDateString & ". New Sales COGS Journal Entry is not added.", False)
+                                                    CommonMethod.LogEntry(logFile, "COGS Journal Entry already exists for " & receiptDate.ToShortDateString & ". New Sales COGS Journal Entry is not added.", False)
                                                 Else
                                                     ' DetailSalesCOGS writes one debit/credit pair per
                                                     ' product type using its cross-reference accounts.
                                                     ' Otherwise a single pair is written using the
                                                     ' location's inventory adjustment accounts.
                                                     If Me.entity.DetailSalesCOGS Then
-                                                        Dim chargeLinesOK As Boolean = True
                                                         Dim missingXref As Boolean = False
                                                         Dim journalEntry As New Intuit.Ipp.Data.JournalEntry
-                                                        Dim linex As New List(Of Intuit.Ipp.Data.Line)
+                                                        Dim journalLines As New List(Of Intuit.Ipp.Data.Line)
                                                         ' The entry is dated the business day, and its
                                                         ' DocNumber is the key used above to detect an
                                                         ' existing entry on a rerun.
-                                                        journalEntry.TxnDate = rq.Date
+                                                        journalEntry.TxnDate = receiptDate.Date
                                                         journalEntry.TxnDateSpecified = True
                                                         journalEntry.DocNumber = "Sales COGS"
                                                         'For each product type in Sales; create a Debit and Credit JournalEntryLineDetail pair
@@ -1268,9 +1255,9 @@ Partial Public Class Main
                                                                 Dim lineDescrip As String = "Invoice " & invoice.DocNumber & " COGS" & " For " & invoice.TxnDate.ToShortDateString
                                                                 'Create Debit and Credit JournalEntryLineDetail as a group of 2
                                                                 Dim txJLine As Intuit.Ipp.Data.Line = CreateTxnJournalEntryLine(Intuit.Ipp.Data.PostingTypeEnum.Debit, cogsAccount, totalCOGS1, entity.QBClassID, lineDescrip)
-                                                                linex.Add(txJLine)
+                                                                journalLines.Add(txJLine)
                                                                 txJLine = CreateTxnJournalEntryLine(Intuit.Ipp.Data.PostingTypeEnum.Credit, invAssetAccount, totalCOGS1, entity.QBClassID, lineDescrip)
-                                                                linex.Add(txJLine)
+                                                                journalLines.Add(txJLine)
                                                             Else
 
                                                                 'flag the missing settings so the journal entry is not posted, then continue
@@ -1299,7 +1286,7 @@ Partial Public Class Main
                                                             End If
                                                         Next
                                                         'Post the lines in a new Journal Entry
-                                                        journalEntry.Line = linex.ToArray()
+                                                        journalEntry.Line = journalLines.ToArray()
                                                         ' A single missing or duplicated cross-reference
                                                         ' leaves the day unposted for COGS and stops the
                                                         ' saved date.
@@ -1327,10 +1314,9 @@ Partial Public Class Main
                                                             End Try
                                                         End If
                                                     Else
-                                                        Dim qboCostAdjust As Boolean = True
                                                         Dim journalEntry As New Intuit.Ipp.Data.JournalEntry
-                                                        Dim linex As New List(Of Intuit.Ipp.Data.Line)
-                                                        journalEntry.TxnDate = rq.Date
+                                                        Dim journalLines As New List(Of Intuit.Ipp.Data.Line)
+                                                        journalEntry.TxnDate = receiptDate.Date
                                                         journalEntry.TxnDateSpecified = True
                                                         journalEntry.DocNumber = "Sales COGS"
 
@@ -1357,11 +1343,11 @@ Partial Public Class Main
                                                         Dim lineDescrip As String = "Invoice " & invoice.DocNumber & " COGS" & " For " & invoice.TxnDate.ToShortDateString
                                                         'Create Debit and Credit JournalEntryLineDetail as a group of 2
                                                         Dim txJLine As Intuit.Ipp.Data.Line = CreateTxnJournalEntryLine(Intuit.Ipp.Data.PostingTypeEnum.Debit, cogsAccount, cogsAmount, entity.QBClassID, lineDescrip)
-                                                        linex.Add(txJLine)
+                                                        journalLines.Add(txJLine)
                                                         txJLine = CreateTxnJournalEntryLine(Intuit.Ipp.Data.PostingTypeEnum.Credit, invAssetAccount, cogsAmount, entity.QBClassID, lineDescrip)
-                                                        linex.Add(txJLine)
+                                                        journalLines.Add(txJLine)
 
-                                                        journalEntry.Line = linex.ToArray
+                                                        journalEntry.Line = journalLines.ToArray
                                                         Try
                                                             If Not String.IsNullOrEmpty(_authTicketInfo.realmId) Then
                                                                 journalEntry = _qBOnlineHelper.Add(Of Intuit.Ipp.Data.JournalEntry)(_authTicketInfo, journalEntry)
@@ -1390,7 +1376,7 @@ Partial Public Class Main
                                         ' No payment summary means no invoice, no payments and
                                         ' no COGS for the day, and the saved date does not
                                         ' move.
-                                        Dim errMsg As String = "Error while processing " & Me.entity.EntityName & " Invoice for " & rq.ToShortDateString & ". Payment information not found. Sales receipt is not added to QuickBooks"
+                                        Dim errMsg As String = "Error while processing " & Me.entity.EntityName & " Invoice for " & receiptDate.ToShortDateString & ". Payment information not found. Sales receipt is not added to QuickBooks"
                                         CommonMethod.LogEntry(logFile, errMsg, True)
                                         'Log error in new errorlog file
                                         CommonMethod.LogEntry(logErrorFile, errMsg, True)
@@ -1402,7 +1388,7 @@ Partial Public Class Main
                                 ' A day with no sales rows posts nothing and leaves the flags
                                 ' in their failing state, so the saved date does not move past
                                 ' it.
-                                CommonMethod.LogEntry(logFile, "No Sales for customer on " & rq.ToShortDateString & ". Invoice is not added.", False)
+                                CommonMethod.LogEntry(logFile, "No Sales for customer on " & receiptDate.ToShortDateString & ". Invoice is not added.", False)
                             End If
 
                             ' The saved last-processed date moves only when the invoice is
@@ -1419,7 +1405,7 @@ Partial Public Class Main
                                     ' This is assigned once per successful day, so after the
                                     ' loop the setting holds the last day that passed the
                                     ' check above.
-                                    tmpEntities.Single.ReceiptLastProcessed = rq
+                                    tmpEntities.Single.ReceiptLastProcessed = receiptDate
                                     strXMLAppSettingsFullFileName = System.IO.Path.Combine(My.Settings.CommonDataFolder, My.Application.Info.ProductName & ".XML")
 
                                     Try
@@ -1429,7 +1415,7 @@ Partial Public Class Main
                                         ' qboFileInfoList still points at the list taken
                                         ' before the loop.
                                         appSettings = New AppClassHelper.AppSettings(My.Settings.CommonDataFolder)
-                                        CommonMethod.LogEntry(logFile, "Last Sales Invoices Processed Date is updated to " & rq.ToShortDateString, False)
+                                        CommonMethod.LogEntry(logFile, "Last Sales Invoices Processed Date is updated to " & receiptDate.ToShortDateString, False)
                                     Catch ex As Exception
                                         CommonMethod.LogEntry(logErrorFile, "Exception while updating Last Process Date: " & ex.Message, True)
                                         If Not Me.hideGUI Then MessageBox.Show("Error saving the updated Settings data", "Settings File Save Error", MessageBoxButtons.OK)
@@ -1443,13 +1429,13 @@ Partial Public Class Main
                             ' An unexpected error ends only the current day. The loop still
                             ' moves to the next day, and because journalPosted was reset, the
                             ' saved date is not advanced for the failed day.
-                            CommonMethod.LogEntry(logErrorFile, "Exception while processing Invoices on " & rq.ToShortDateString & ": " & ex.Message, True)
-                            If Not Me.hideGUI Then MessageBox.Show("Error processing Invoices on " & rq.ToShortDateString & ":" & vbLf & vbLf & ex.Message)
+                            CommonMethod.LogEntry(logErrorFile, "Exception while processing Invoices on " & receiptDate.ToShortDateString & ": " & ex.Message, True)
+                            If Not Me.hideGUI Then MessageBox.Show("Error processing Invoices on " & receiptDate.ToShortDateString & ":" & vbLf & vbLf & ex.Message)
                             If Not ex.InnerException Is Nothing AndAlso Not String.IsNullOrEmpty(ex.InnerException.Message) Then
                                 CommonMethod.LogEntry(logErrorFile, vbTab & "Inner Exception: " & ex.InnerException.Message, True)
                             End If
                         End Try
-                        rq = rq.AddDays(1)
+                        receiptDate = receiptDate.AddDays(1)
                     Loop
                     CommonMethod.LogEntry(logFile, Me.entity.EntityName & " Invoice processing completed.", False)
 
