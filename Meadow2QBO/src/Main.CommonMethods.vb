@@ -173,7 +173,7 @@ Partial Public Class Main
     ''' Every programmatic rebind sets initializing first so this handler does nothing. Otherwise
     ''' rebinding would re-enter the location logic and could prompt again.
     ''' </summary>
-    Private Sub cmbSelectQBFile_SelectedIndexChanged(sender As Object, e As EventArgs) _
+    Private Sub cmbSelectLocation_SelectedIndexChanged(sender As Object, e As EventArgs) _
         Handles cmbSelectLocation.SelectedIndexChanged
         If Not initializing Then
             Text = My.Application.Info.Title
@@ -525,8 +525,7 @@ Partial Public Class Main
         Try
             frm.ShowDialog()
         Catch ex As Exception
-        Dim locH As Integer = 1
-        'problem disposing of DeleteTransactions Form
+            'problem disposing of DeleteTransactions Form
         End Try
         ResetForm()
     End Sub
@@ -573,7 +572,6 @@ Partial Public Class Main
                     From x As QBFileInfo In appSettings.QBOFileInfoList _
                     Where x.QBPathOrRealm = entitySelectQBO.QBRealmID
             If qboFileSelect.Count = 1 Then
-                Dim qboFile As QBFileInfo = qboFileSelect.Single
                 lblStatus.Text = ""
                 btnDisconnectQBO.Visible = True
             Else

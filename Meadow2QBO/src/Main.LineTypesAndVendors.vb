@@ -121,20 +121,20 @@ Partial Public Class Main
         line.DetailType = LineDetailTypeEnum.JournalEntryLineDetail
         line.DetailTypeSpecified = True
         'Create journal entry line detail object
-        Dim groupLineDetail As New Intuit.Ipp.Data.JournalEntryLineDetail
-        groupLineDetail.PostingType = postingType
+        Dim journalEntryLineDetail As New Intuit.Ipp.Data.JournalEntryLineDetail
+        journalEntryLineDetail.PostingType = postingType
         ' Without this flag the serializer omits the debit or credit side from the line.
-        groupLineDetail.PostingTypeSpecified = True
+        journalEntryLineDetail.PostingTypeSpecified = True
         Dim accountRef As New Intuit.Ipp.Data.ReferenceType
         accountRef.Value = accountRefID
-        groupLineDetail.AccountRef = accountRef
+        journalEntryLineDetail.AccountRef = accountRef
         If Not String.IsNullOrEmpty(classRefId) Then
             Dim classRef As New Intuit.Ipp.Data.ReferenceType
             classRef.Value = classRefId
-            groupLineDetail.ClassRef = classRef
+            journalEntryLineDetail.ClassRef = classRef
         End If
         'Set line detail to txn line object
-        line.AnyIntuitObject = groupLineDetail
+        line.AnyIntuitObject = journalEntryLineDetail
         'Set line amount
         line.AmountSpecified = True
         line.Amount = amount
@@ -159,7 +159,7 @@ Partial Public Class Main
         ' The expense line joins the bill only when its amount is non-zero, so a zero expense adds
         ' no empty line.
         If expenseLine IsNot Nothing Then
-            If (CDec(expenseLine.Amount) <> 0) Then
+            If (expenseLine.Amount <> 0) Then
                 'Add expense line to valid lines.
                 billLines.Add(expenseLine)
             End If
@@ -175,7 +175,7 @@ Partial Public Class Main
             End If
             ' The remaining excise goes to the excise COGS account and carries the entity class
             ' only when class tracking is on.
-            If CDec(totalExciseTaxAmount) <> 0 Then
+            If totalExciseTaxAmount <> 0 Then
                 expenseLine = New Intuit.Ipp.Data.Line
                 expenseLine.DetailType = LineDetailTypeEnum.AccountBasedExpenseLineDetail
                 expenseLine.DetailTypeSpecified = True
@@ -194,7 +194,7 @@ Partial Public Class Main
                 billLines.Add(expenseLine)
             End If
             'Add line for Ship/Handling amount if needed
-            If CDec(shipHandleAmount) <> 0 Then
+            If shipHandleAmount <> 0 Then
                 expenseLine = New Intuit.Ipp.Data.Line
                 expenseLine.DetailType = LineDetailTypeEnum.AccountBasedExpenseLineDetail
                 expenseLine.DetailTypeSpecified = True

@@ -135,12 +135,8 @@ Partial Public Class Main
             Else
                 QBORealmID = ""
             End If
-
-
-            Dim dbProcessing As Boolean = True
             ActiveQBORealmID = entity.QBRealmID
-            Dim allFiles = appSettings.QBOFileInfoList
-            Dim activeFile = From x In allFiles
+            Dim activeFile = From x In appSettings.QBOFileInfoList
          Where x.QBPathOrRealm = ActiveQBORealmID
 
             Dim CompanyName As String = ""
