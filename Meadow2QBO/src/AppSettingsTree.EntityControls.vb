@@ -15,7 +15,7 @@ Partial Public Class AppSettingsTree
     ''' only while no difference has been found yet.
     ''' </summary>
     Private Sub panEntity_Validating(sender As Object, e As CancelEventArgs) Handles panEntity.Validating
-        Dim bolCopareEntities As Boolean = False
+        Dim bolCompareEntities As Boolean = False
         Dim strOperation As String = ""
 
         ' The operation word is used only in the save prompt wording.
@@ -36,9 +36,9 @@ Partial Public Class AppSettingsTree
         ignoredObjectList.Add("InvAdjustXref")
 
         ' True means every field outside the ignored lists matches.
-        bolCopareEntities = AppMethodHelper.CompareObjects(initialEntity, currentEntity, ignoredObjectList)
+        bolCompareEntities = AppMethodHelper.CompareObjects(initialEntity, currentEntity, ignoredObjectList)
 
-        If bolCopareEntities Then
+        If bolCompareEntities Then
             ' A missing list and an empty list count as the same, so a list that was never created
             ' does not count as a change.
             If initialEntity.ProductXref Is Nothing AndAlso currentEntity.ProductXref Is Nothing Then
@@ -46,17 +46,17 @@ Partial Public Class AppSettingsTree
             ElseIf initialEntity.ProductXref Is Nothing Or currentEntity.ProductXref Is Nothing Then
                 If initialEntity.ProductXref Is Nothing Then
                     If currentEntity.ProductXref.Count > 0 Then
-                        bolCopareEntities = False
+                        bolCompareEntities = False
                     End If
                 Else
                     If initialEntity.ProductXref.Count > 0 Then
-                        bolCopareEntities = False
+                        bolCompareEntities = False
                     End If
                 End If
             Else
                 ' A change in entry count alone is enough to treat the list as changed.
                 If initialEntity.ProductXref.Count <> currentEntity.ProductXref.Count Then
-                    bolCopareEntities = False
+                    bolCompareEntities = False
                 Else
                     ' Both lists are sorted by trimmed, upper-cased MeadowValue so that reordered
                     ' entries do not count as a change. The sort happens in place, so both
@@ -67,154 +67,154 @@ Partial Public Class AppSettingsTree
                     For itemIx As Integer = 0 To initialEntity.ProductXref.Count - 1
                         ' Entries are compared pairwise by position after sorting; the loop stops
                         ' at the first pair that differs.
-                        bolCopareEntities = AppMethodHelper.CompareObjects(initialEntity.ProductXref(itemIx), currentEntity.ProductXref(itemIx), Nothing)
-                        If Not bolCopareEntities Then Exit For        'we've found a difference, we're done
+                        bolCompareEntities = AppMethodHelper.CompareObjects(initialEntity.ProductXref(itemIx), currentEntity.ProductXref(itemIx), Nothing)
+                        If Not bolCompareEntities Then Exit For        'we've found a difference, we're done
                     Next
                 End If
             End If
         End If
 
         ' Payment item mappings, with the same rules as the product mappings.
-        If bolCopareEntities Then
+        If bolCompareEntities Then
             If initialEntity.PaymentItemXref Is Nothing AndAlso currentEntity.PaymentItemXref Is Nothing Then
                 'They match perfectly, do nothing
             ElseIf initialEntity.PaymentItemXref Is Nothing Or currentEntity.PaymentItemXref Is Nothing Then
                 If initialEntity.PaymentItemXref Is Nothing Then
                     If currentEntity.PaymentItemXref.Count > 0 Then
-                        bolCopareEntities = False
+                        bolCompareEntities = False
                     End If
                 Else
                     If initialEntity.PaymentItemXref.Count > 0 Then
-                        bolCopareEntities = False
+                        bolCompareEntities = False
                     End If
                 End If
             Else
                 If initialEntity.PaymentItemXref.Count <> currentEntity.PaymentItemXref.Count Then
-                    bolCopareEntities = False
+                    bolCompareEntities = False
                 Else
                     initialEntity.PaymentItemXref.Sort(Function(x, y) x.MeadowValue.Trim.ToUpper.CompareTo(y.MeadowValue.Trim.ToUpper))
                     currentEntity.PaymentItemXref.Sort(Function(x, y) x.MeadowValue.Trim.ToUpper.CompareTo(y.MeadowValue.Trim.ToUpper))
                     For itemIx As Integer = 0 To initialEntity.PaymentItemXref.Count - 1
-                        bolCopareEntities = AppMethodHelper.CompareObjects(initialEntity.PaymentItemXref(itemIx), currentEntity.PaymentItemXref(itemIx), Nothing)
-                        If Not bolCopareEntities Then Exit For        'we've found a difference, we're done
+                        bolCompareEntities = AppMethodHelper.CompareObjects(initialEntity.PaymentItemXref(itemIx), currentEntity.PaymentItemXref(itemIx), Nothing)
+                        If Not bolCompareEntities Then Exit For        'we've found a difference, we're done
                     Next
                 End If
             End If
         End If
 
         ' Tax item mappings, with the same rules.
-        If bolCopareEntities Then
+        If bolCompareEntities Then
             If initialEntity.TaxItemXref Is Nothing AndAlso currentEntity.TaxItemXref Is Nothing Then
                 'They match perfectly, do nothing
             ElseIf initialEntity.TaxItemXref Is Nothing Or currentEntity.TaxItemXref Is Nothing Then
                 If initialEntity.TaxItemXref Is Nothing Then
                     If currentEntity.TaxItemXref.Count > 0 Then
-                        bolCopareEntities = False
+                        bolCompareEntities = False
                     End If
                 Else
                     If initialEntity.TaxItemXref.Count > 0 Then
-                        bolCopareEntities = False
+                        bolCompareEntities = False
                     End If
                 End If
             Else
                 If initialEntity.TaxItemXref.Count <> currentEntity.TaxItemXref.Count Then
-                    bolCopareEntities = False
+                    bolCompareEntities = False
                 Else
                     initialEntity.TaxItemXref.Sort(Function(x, y) x.MeadowValue.Trim.ToUpper.CompareTo(y.MeadowValue.Trim.ToUpper))
                     currentEntity.TaxItemXref.Sort(Function(x, y) x.MeadowValue.Trim.ToUpper.CompareTo(y.MeadowValue.Trim.ToUpper))
                     For itemIx As Integer = 0 To initialEntity.TaxItemXref.Count - 1
-                        bolCopareEntities = AppMethodHelper.CompareObjects(initialEntity.TaxItemXref(itemIx), currentEntity.TaxItemXref(itemIx), Nothing)
-                        If Not bolCopareEntities Then Exit For        'we've found a difference, we're done
+                        bolCompareEntities = AppMethodHelper.CompareObjects(initialEntity.TaxItemXref(itemIx), currentEntity.TaxItemXref(itemIx), Nothing)
+                        If Not bolCompareEntities Then Exit For        'we've found a difference, we're done
                     Next
                 End If
             End If
         End If
 
         ' Vendor mappings, with the same rules.
-        If bolCopareEntities Then
+        If bolCompareEntities Then
             If initialEntity.VendorXref Is Nothing AndAlso currentEntity.VendorXref Is Nothing Then
                 'They match perfectly, do nothing
             ElseIf initialEntity.VendorXref Is Nothing Or currentEntity.VendorXref Is Nothing Then
                 If initialEntity.VendorXref Is Nothing Then
                     If currentEntity.VendorXref.Count > 0 Then
-                        bolCopareEntities = False
+                        bolCompareEntities = False
                     End If
                 Else
                     If initialEntity.VendorXref.Count > 0 Then
-                        bolCopareEntities = False
+                        bolCompareEntities = False
                     End If
                 End If
             Else
                 If initialEntity.VendorXref.Count <> currentEntity.VendorXref.Count Then
-                    bolCopareEntities = False
+                    bolCompareEntities = False
                 Else
                     initialEntity.VendorXref.Sort(Function(x, y) x.MeadowValue.Trim.ToUpper.CompareTo(y.MeadowValue.Trim.ToUpper))
                     currentEntity.VendorXref.Sort(Function(x, y) x.MeadowValue.Trim.ToUpper.CompareTo(y.MeadowValue.Trim.ToUpper))
                     For itemIx As Integer = 0 To initialEntity.VendorXref.Count - 1
-                        bolCopareEntities = AppMethodHelper.CompareObjects(initialEntity.VendorXref(itemIx), currentEntity.VendorXref(itemIx), Nothing)
-                        If Not bolCopareEntities Then Exit For        'we've found a difference, we're done
+                        bolCompareEntities = AppMethodHelper.CompareObjects(initialEntity.VendorXref(itemIx), currentEntity.VendorXref(itemIx), Nothing)
+                        If Not bolCompareEntities Then Exit For        'we've found a difference, we're done
                     Next
                 End If
             End If
         End If
 
         ' Cash drop mappings, with the same rules.
-        If bolCopareEntities Then
+        If bolCompareEntities Then
             If initialEntity.CashDropXref Is Nothing AndAlso currentEntity.CashDropXref Is Nothing Then
                 'They match perfectly, do nothing
             ElseIf initialEntity.CashDropXref Is Nothing Or currentEntity.CashDropXref Is Nothing Then
                 If initialEntity.CashDropXref Is Nothing Then
                     If currentEntity.CashDropXref.Count > 0 Then
-                        bolCopareEntities = False
+                        bolCompareEntities = False
                     End If
                 Else
                     If initialEntity.CashDropXref.Count > 0 Then
-                        bolCopareEntities = False
+                        bolCompareEntities = False
                     End If
                 End If
             Else
                 If initialEntity.CashDropXref.Count <> currentEntity.CashDropXref.Count Then
-                    bolCopareEntities = False
+                    bolCompareEntities = False
                 Else
                     initialEntity.CashDropXref.Sort(Function(x, y) x.MeadowValue.Trim.ToUpper.CompareTo(y.MeadowValue.Trim.ToUpper))
                     currentEntity.CashDropXref.Sort(Function(x, y) x.MeadowValue.Trim.ToUpper.CompareTo(y.MeadowValue.Trim.ToUpper))
                     For itemIx As Integer = 0 To initialEntity.CashDropXref.Count - 1
-                        bolCopareEntities = AppMethodHelper.CompareObjects(initialEntity.CashDropXref(itemIx), currentEntity.CashDropXref(itemIx), Nothing)
-                        If Not bolCopareEntities Then Exit For        'we've found a difference, we're done
+                        bolCompareEntities = AppMethodHelper.CompareObjects(initialEntity.CashDropXref(itemIx), currentEntity.CashDropXref(itemIx), Nothing)
+                        If Not bolCompareEntities Then Exit For        'we've found a difference, we're done
                     Next
                 End If
             End If
         End If
 
         ' Inventory adjustment mappings, with the same rules.
-        If bolCopareEntities Then
+        If bolCompareEntities Then
             If initialEntity.InvAdjustXref Is Nothing AndAlso currentEntity.InvAdjustXref Is Nothing Then
                 'They match perfectly, do nothing
             ElseIf initialEntity.InvAdjustXref Is Nothing Or currentEntity.InvAdjustXref Is Nothing Then
                 If initialEntity.InvAdjustXref Is Nothing Then
                     If currentEntity.InvAdjustXref.Count > 0 Then
-                        bolCopareEntities = False
+                        bolCompareEntities = False
                     End If
                 Else
                     If initialEntity.InvAdjustXref.Count > 0 Then
-                        bolCopareEntities = False
+                        bolCompareEntities = False
                     End If
                 End If
             Else
                 If initialEntity.InvAdjustXref.Count <> currentEntity.InvAdjustXref.Count Then
-                    bolCopareEntities = False
+                    bolCompareEntities = False
                 Else
                     initialEntity.InvAdjustXref.Sort(Function(x, y) x.MeadowValue.Trim.ToUpper.CompareTo(y.MeadowValue.Trim.ToUpper))
                     currentEntity.InvAdjustXref.Sort(Function(x, y) x.MeadowValue.Trim.ToUpper.CompareTo(y.MeadowValue.Trim.ToUpper))
                     For itemIx As Integer = 0 To initialEntity.InvAdjustXref.Count - 1
-                        bolCopareEntities = AppMethodHelper.CompareObjects(initialEntity.InvAdjustXref(itemIx), currentEntity.InvAdjustXref(itemIx), Nothing)
-                        If Not bolCopareEntities Then Exit For        'we've found a difference, we're done
+                        bolCompareEntities = AppMethodHelper.CompareObjects(initialEntity.InvAdjustXref(itemIx), currentEntity.InvAdjustXref(itemIx), Nothing)
+                        If Not bolCompareEntities Then Exit For        'we've found a difference, we're done
                     Next
                 End If
             End If
         End If
 
-        If bolCopareEntities = False Then
+        If bolCompareEntities = False Then
             If MessageBox.Show("Entity changes have been made. Do you want to " & strOperation & "  the changes?", "Unsaved changes", MessageBoxButtons.YesNo) = DialogResult.Yes Then
                 Dim strError As String = ValidateSettings("Entity")
                 If String.IsNullOrEmpty(strError) Then

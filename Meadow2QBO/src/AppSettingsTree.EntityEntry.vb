@@ -278,10 +278,10 @@ Partial Public Class AppSettingsTree
             ' Value.ToString throw NullReferenceException.
             For Each vendorRow As DataGridViewRow In dgvVendorXref.Rows
                 If Not vendorRow.IsNewRow Then
-                    Dim newCryptXref As New MeadowXref
-                    newCryptXref.MeadowValue = vendorRow.Cells(meadowVendorIdx).Value.ToString.Trim
-                    newCryptXref.QBListID = vendorRow.Cells(qbVendorIdx).Value.ToString
-                    vendorMap.Add(newCryptXref)
+                    Dim newVendorXref As New MeadowXref
+                    newVendorXref.MeadowValue = vendorRow.Cells(meadowVendorIdx).Value.ToString.Trim
+                    newVendorXref.QBListID = vendorRow.Cells(qbVendorIdx).Value.ToString
+                    vendorMap.Add(newVendorXref)
                 End If
             Next
             ' The sort ignores case, for example "abc" and "ABC" compare equal. Duplicate names
@@ -293,17 +293,17 @@ Partial Public Class AppSettingsTree
 
         If processingCashDrop Then
             newEntity.QBDropClearingAccountID = cmbDropClearingAccount.SelectedValue
-            Dim cryptMap As New List(Of MeadowXref)
-            For Each cryptRow As DataGridViewRow In dgvDropXref.Rows
-                If Not cryptRow.IsNewRow Then
-                    Dim newCryptXref As New MeadowXref
-                    newCryptXref.MeadowValue = cryptRow.Cells(meadowCashDropToFromIdx).Value.ToString.Trim
-                    newCryptXref.QBListID = cryptRow.Cells(qbCashDropAcctIdx).Value.ToString
-                    cryptMap.Add(newCryptXref)
+            Dim cashDropMap As New List(Of MeadowXref)
+            For Each cashDropRow As DataGridViewRow In dgvDropXref.Rows
+                If Not cashDropRow.IsNewRow Then
+                    Dim newCashDropXref As New MeadowXref
+                    newCashDropXref.MeadowValue = cashDropRow.Cells(meadowCashDropToFromIdx).Value.ToString.Trim
+                    newCashDropXref.QBListID = cashDropRow.Cells(qbCashDropAcctIdx).Value.ToString
+                    cashDropMap.Add(newCashDropXref)
                 End If
             Next
-            If cryptMap.Count > 1 Then cryptMap.Sort(Function(x, y) x.MeadowValue.ToUpper.CompareTo(y.MeadowValue.ToUpper))
-            newEntity.CashDropXref = cryptMap
+            If cashDropMap.Count > 1 Then cashDropMap.Sort(Function(x, y) x.MeadowValue.ToUpper.CompareTo(y.MeadowValue.ToUpper))
+            newEntity.CashDropXref = cashDropMap
         End If
 
         If processingInvAdjustment Then

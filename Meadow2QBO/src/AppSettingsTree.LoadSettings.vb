@@ -67,7 +67,7 @@ Partial Public Class AppSettingsTree
 
             ' Zero is treated as unset and shown as 30.
             If appSettings.LogFileRetention = 0 Then
-                txtLogRetention.Text = (30).ToString
+                txtLogRetention.Text = AppMethodHelper.LogFileRetention.ToString
             Else
                 txtLogRetention.Text = appSettings.LogFileRetention.ToString
             End If

@@ -283,7 +283,7 @@ Partial Public Class AppSettingsTree
                 End If
                 ActiveQBORealmID = currentEntity.QBRealmID
                 currentEntity.EntityName = txtEntityName.Text.Trim
-                Dim intMeadowID = CInt(0)
+                Dim intMeadowID = 0
                 ' MeadowID is kept only as a positive integer in normalized form, e.g. " 007 "
                 ' becomes "7". Input such as "0", "-3" or "abc" is stored as "".
                 If Int32.TryParse(txtMeadowID.Text.Trim, intMeadowID) Then
@@ -356,7 +356,7 @@ Partial Public Class AppSettingsTree
                     lblEntityID.Text = ""
                     initialEntity = New MeadowEntity
                     initialEntity.EntityName = txtEntityName.Text.Trim
-                    intMeadowID = CInt(0)
+                    intMeadowID = 0
                     If Int32.TryParse(txtMeadowID.Text.Trim, intMeadowID) Then
                         If intMeadowID > 0 Then
                             initialEntity.MeadowID = CInt(txtMeadowID.Text.Trim).ToString

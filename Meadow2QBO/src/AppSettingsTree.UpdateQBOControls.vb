@@ -449,7 +449,7 @@ Partial Public Class AppSettingsTree
             Me.qbLoyaltyItemList = New List(Of Intuit.Ipp.Data.Item)
             ' Each item combo gets its own List built from the same filter. Combos bound to one
             ' shared list share a CurrencyManager and would change selection together.
-            For Each item In (From x As Intuit.Ipp.Data.Item In Me.qbAllServiceItemList Where x.Type = CType(8, Intuit.Ipp.Data.ItemTypeEnum))
+            For Each item In (From x As Intuit.Ipp.Data.Item In Me.qbAllServiceItemList Where x.Type = Intuit.Ipp.Data.ItemTypeEnum.Service)
                 Me.qbLoyaltyItemList.Add(item)
             Next
 
@@ -475,7 +475,7 @@ Partial Public Class AppSettingsTree
 
 
             Me.qbFeesItemList = New List(Of Intuit.Ipp.Data.Item)
-            For Each item In (From x As Intuit.Ipp.Data.Item In Me.qbAllServiceItemList Where x.Type = CType(8, Intuit.Ipp.Data.ItemTypeEnum))
+            For Each item In (From x As Intuit.Ipp.Data.Item In Me.qbAllServiceItemList Where x.Type = Intuit.Ipp.Data.ItemTypeEnum.Service)
                 Me.qbFeesItemList.Add(item)
             Next
 
@@ -498,7 +498,7 @@ Partial Public Class AppSettingsTree
             Me.initializing = False
 
             Me.qbCreditItemList = New List(Of Intuit.Ipp.Data.Item)
-            For Each item In (From x As Intuit.Ipp.Data.Item In Me.qbAllServiceItemList Where x.Type = CType(8, Intuit.Ipp.Data.ItemTypeEnum))
+            For Each item In (From x As Intuit.Ipp.Data.Item In Me.qbAllServiceItemList Where x.Type = Intuit.Ipp.Data.ItemTypeEnum.Service)
                 Me.qbCreditItemList.Add(item)
             Next
 
@@ -521,7 +521,7 @@ Partial Public Class AppSettingsTree
             Me.initializing = False
 
             Me.qbAdjustmentItemList = New List(Of Intuit.Ipp.Data.Item)
-            For Each item In (From x As Intuit.Ipp.Data.Item In Me.qbAllServiceItemList Where x.Type = CType(8, Intuit.Ipp.Data.ItemTypeEnum))
+            For Each item In (From x As Intuit.Ipp.Data.Item In Me.qbAllServiceItemList Where x.Type = Intuit.Ipp.Data.ItemTypeEnum.Service)
                 Me.qbAdjustmentItemList.Add(item)
             Next
 
@@ -543,7 +543,7 @@ Partial Public Class AppSettingsTree
 
             Me.initializing = False
             Me.qbTotalSalesOffsetItemList = New List(Of Intuit.Ipp.Data.Item)
-            For Each item In (From x As Intuit.Ipp.Data.Item In Me.qbAllServiceItemList Where x.Type = CType(8, Intuit.Ipp.Data.ItemTypeEnum))
+            For Each item In (From x As Intuit.Ipp.Data.Item In Me.qbAllServiceItemList Where x.Type = Intuit.Ipp.Data.ItemTypeEnum.Service)
                 Me.qbTotalSalesOffsetItemList.Add(item)
             Next
 
@@ -566,7 +566,7 @@ Partial Public Class AppSettingsTree
             Me.initializing = False
 
             Me.qbDiscountItemList = New List(Of Intuit.Ipp.Data.Item)
-            For Each item In (From x As Intuit.Ipp.Data.Item In Me.qbAllServiceItemList Where x.Type = CType(8, Intuit.Ipp.Data.ItemTypeEnum))
+            For Each item In (From x As Intuit.Ipp.Data.Item In Me.qbAllServiceItemList Where x.Type = Intuit.Ipp.Data.ItemTypeEnum.Service)
                 Me.qbDiscountItemList.Add(item)
             Next
 
@@ -595,7 +595,7 @@ Partial Public Class AppSettingsTree
             Me.initializing = False
 
             Me.qbReturnItemList = New List(Of Intuit.Ipp.Data.Item)
-            For Each item In (From x As Intuit.Ipp.Data.Item In Me.qbAllServiceItemList Where x.Type = CType(8, Intuit.Ipp.Data.ItemTypeEnum))
+            For Each item In (From x As Intuit.Ipp.Data.Item In Me.qbAllServiceItemList Where x.Type = Intuit.Ipp.Data.ItemTypeEnum.Service)
                 Me.qbReturnItemList.Add(item)
             Next
 
@@ -992,20 +992,20 @@ Partial Public Class AppSettingsTree
                     ' the cell blank.
                     If Not entityQuery.Single.VendorXref Is Nothing AndAlso entityQuery.Single.VendorXref.Count > 0 Then
                         For Each vendorMap In entityQuery.Single.VendorXref
-                            Dim intvendorRowIndex = Me.dgvVendorXref.Rows.Add
+                            Dim intVendorRowIndex = Me.dgvVendorXref.Rows.Add
 
-                            Me.dgvVendorXref.Rows.Item(intvendorRowIndex).Cells.Item(Me.meadowVendorIdx).Value = vendorMap.MeadowValue
+                            Me.dgvVendorXref.Rows.Item(intVendorRowIndex).Cells.Item(Me.meadowVendorIdx).Value = vendorMap.MeadowValue
 
                             If String.IsNullOrEmpty(vendorMap.QBListID) Then
-                                Me.dgvVendorXref.Rows.Item(intvendorRowIndex).Cells.Item(Me.qbVendorIdx).Value = ""
+                                Me.dgvVendorXref.Rows.Item(intVendorRowIndex).Cells.Item(Me.qbVendorIdx).Value = ""
 
                             Else
-                                Dim qboVendortListId = (From x As Intuit.Ipp.Data.Vendor In Me.qbVendorList Where x.Id = vendorMap.QBListID)
+                                Dim qboVendorListId = (From x As Intuit.Ipp.Data.Vendor In Me.qbVendorList Where x.Id = vendorMap.QBListID)
 
-                                If qboVendortListId.Count = 1 Then
-                                    Me.dgvVendorXref.Rows.Item(intvendorRowIndex).Cells.Item(Me.qbVendorIdx).Value = qboVendortListId.Single.Id
+                                If qboVendorListId.Count = 1 Then
+                                    Me.dgvVendorXref.Rows.Item(intVendorRowIndex).Cells.Item(Me.qbVendorIdx).Value = qboVendorListId.Single.Id
                                 Else
-                                    Me.dgvVendorXref.Rows.Item(intvendorRowIndex).Cells.Item(Me.qbVendorIdx).Value = ""
+                                    Me.dgvVendorXref.Rows.Item(intVendorRowIndex).Cells.Item(Me.qbVendorIdx).Value = ""
                                 End If
                             End If
                         Next

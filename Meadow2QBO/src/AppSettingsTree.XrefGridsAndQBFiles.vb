@@ -88,10 +88,10 @@ Partial Public Class AppSettingsTree
         Dim _vendorXref As New List(Of MeadowXref)
         For Each _row As DataGridViewRow In dgvVendorXref.Rows
             If Not _row.IsNewRow Then
-                Dim _asset As New MeadowXref
-                _asset.MeadowValue = _row.Cells(meadowVendorIdx).Value.ToString.Trim
-                _asset.QBListID = _row.Cells(qbVendorIdx).Value.ToString
-                _vendorXref.Add(_asset)
+                Dim _xrefEntry As New MeadowXref
+                _xrefEntry.MeadowValue = _row.Cells(meadowVendorIdx).Value.ToString.Trim
+                _xrefEntry.QBListID = _row.Cells(qbVendorIdx).Value.ToString
+                _vendorXref.Add(_xrefEntry)
             End If
         Next
         If _vendorXref.Count > 1 Then
@@ -113,15 +113,15 @@ Partial Public Class AppSettingsTree
     Private Sub dgvDropXref_RowValidating(sender As Object, e As System.Windows.Forms.DataGridViewCellCancelEventArgs) Handles dgvDropXref.RowValidating
         If Not initializing Then
             If dgvDropXref.Rows(e.RowIndex).IsNewRow Then Return
-            Dim _meadow2From = dgvDropXref.Rows(e.RowIndex).Cells(meadowCashDropToFromIdx).FormattedValue.ToString.Trim.ToUpper
+            Dim _meadowToFrom = dgvDropXref.Rows(e.RowIndex).Cells(meadowCashDropToFromIdx).FormattedValue.ToString.Trim.ToUpper
             Dim _acct = ""
             If dgvDropXref.Rows(e.RowIndex).Cells(qbCashDropAcctIdx).Value IsNot Nothing Then
                 _acct = dgvDropXref.Rows(e.RowIndex).Cells(qbCashDropAcctIdx).Value.ToString.Trim.ToUpper
             End If
             ' Same rule as the vendor grid: the To/From text and the account are both required.
             ' The text is trimmed and upper-cased for matching.
-            If String.IsNullOrEmpty(_meadow2From) Or String.IsNullOrEmpty(_acct) Then
-                If String.IsNullOrEmpty(_meadow2From) Then
+            If String.IsNullOrEmpty(_meadowToFrom) Or String.IsNullOrEmpty(_acct) Then
+                If String.IsNullOrEmpty(_meadowToFrom) Then
                     MessageBox.Show("The Meadow To/From value cannot be blank")
                 Else
                     MessageBox.Show("Please select a QuickBooks G/L Account")
@@ -133,7 +133,7 @@ Partial Public Class AppSettingsTree
             Dim _rowCount As Integer = 0
             For Each _row As DataGridViewRow In dgvDropXref.Rows
                 If Not _row.IsNewRow And Not e.RowIndex = _rowCount Then
-                    If _row.Cells(meadowCashDropToFromIdx).FormattedValue.ToString.Trim.ToUpper = _meadow2From Then
+                    If _row.Cells(meadowCashDropToFromIdx).FormattedValue.ToString.Trim.ToUpper = _meadowToFrom Then
                         MessageBox.Show("The Meadow To/From value '" & _row.Cells(meadowCashDropToFromIdx).FormattedValue.ToString.Trim & "' is already in the cross reference table.")
                         e.Cancel = True
                     End If
@@ -148,10 +148,10 @@ Partial Public Class AppSettingsTree
             Dim _DropXref As New List(Of MeadowXref)
             For Each _row As DataGridViewRow In dgvDropXref.Rows
                 If Not _row.IsNewRow Then
-                    Dim _asset As New MeadowXref
-                    _asset.MeadowValue = _row.Cells(meadowCashDropToFromIdx).Value.ToString.Trim
-                    _asset.QBListID = _row.Cells(qbCashDropAcctIdx).Value.ToString
-                    _DropXref.Add(_asset)
+                    Dim _xrefEntry As New MeadowXref
+                    _xrefEntry.MeadowValue = _row.Cells(meadowCashDropToFromIdx).Value.ToString.Trim
+                    _xrefEntry.QBListID = _row.Cells(qbCashDropAcctIdx).Value.ToString
+                    _DropXref.Add(_xrefEntry)
                 End If
             Next
             ' Sorted case-insensitively by the Meadow value, matching the duplicate rule in
@@ -222,10 +222,10 @@ Partial Public Class AppSettingsTree
             Dim _InvAdjustXref As New List(Of MeadowXref)
             For Each _row As DataGridViewRow In dgvInvAdjustXref.Rows
                 If Not _row.IsNewRow Then
-                    Dim _asset As New MeadowXref
-                    _asset.MeadowValue = _row.Cells(meadowInvAdjustReasonIdx).Value.ToString.Trim
-                    _asset.QBListID = _row.Cells(qbInvAdjustReasonAcctIdx).Value.ToString
-                    _InvAdjustXref.Add(_asset)
+                    Dim _xrefEntry As New MeadowXref
+                    _xrefEntry.MeadowValue = _row.Cells(meadowInvAdjustReasonIdx).Value.ToString.Trim
+                    _xrefEntry.QBListID = _row.Cells(qbInvAdjustReasonAcctIdx).Value.ToString
+                    _InvAdjustXref.Add(_xrefEntry)
                 End If
             Next
             ' Sorted case-insensitively by reason, matching the duplicate rule in RowValidating.
@@ -291,8 +291,6 @@ Partial Public Class AppSettingsTree
     End Sub
     Private Sub lbQBFiles_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lbQBFiles.SelectedIndexChanged
         If Not initializing Then
-            Dim _newIDstring As String = ""
-            _newIDstring = ""
             btnDelete.Enabled = True
             btnSaveQBFiles.Enabled = True
             Dim _ignorePropList As New List(Of String)

@@ -103,7 +103,6 @@ Public Class DeleteTransactions
 
             If qboFileInfo.Count = 1 Then
 
-                Dim q As AppClassHelper.QBFileInfo = qboFileInfo.Single
                 lblStatus.Text = ""
 
             Else
@@ -280,7 +279,7 @@ Public Class DeleteTransactions
                     lblStatus.Text = "Deleting Invoices and Payments..."
                     lblStatus.Refresh()
 
-                    ' The filter keeps the flag name as it stands: removeMatch True means the
+                    ' The filter keeps the flag name as it stands: keepMatch True means the
                     ' invoice stays in the list and is deleted, False means it is dropped and left
                     ' untouched. With class tracking on, an invoice stays only if its header class
                     ' (per-transaction mode) or any sales line class (per-line mode) equals the
@@ -290,14 +289,14 @@ Public Class DeleteTransactions
                         For idx As Integer = tmpInvoiceList.Count - 1 To 0 Step -1
 
                             Dim qboInvoice As Intuit.Ipp.Data.Invoice = tmpInvoiceList(idx)
-                            Dim removeMatch As Boolean = False
+                            Dim keepMatch As Boolean = False
 
                             If classTrackingPerTxn Then
 
                                 If Not qboInvoice.ClassRef Is Nothing Then
                                     If qboInvoice.ClassRef.Value = DirectCast(cmbSelectLocation.SelectedItem, AppClassHelper.MeadowEntity).QBClassID Then
                                         'We wil be keeping this invoice
-                                        removeMatch = True
+                                        keepMatch = True
                                     End If
                                 End If
 
@@ -309,7 +308,7 @@ Public Class DeleteTransactions
                                         If Not specifiedItemDetail.ClassRef Is Nothing Then
                                             If specifiedItemDetail.ClassRef.Value = DirectCast(cmbSelectLocation.SelectedItem, AppClassHelper.MeadowEntity).QBClassID Then
                                                 'We wil be keeping this invoice
-                                                removeMatch = True
+                                                keepMatch = True
                                                 Exit For
                                             End If
                                         End If
@@ -318,7 +317,7 @@ Public Class DeleteTransactions
 
                             End If
 
-                            If Not removeMatch Then
+                            If Not keepMatch Then
                                 'This invoice is being removed because it does not have the selected class
                                 tmpInvoiceList.RemoveAt(idx)
                             End If
@@ -331,25 +330,25 @@ Public Class DeleteTransactions
                         For idx As Integer = tmpInvoiceList.Count - 1 To 0 Step -1
 
                             Dim qboInvoice As Intuit.Ipp.Data.Invoice = tmpInvoiceList(idx)
-                            Dim removeMatch As Boolean = True
+                            Dim keepMatch As Boolean = True
 
                             If qboInvoice.ClassRef Is Nothing Then
                                 For Each lineItem In qboInvoice.Line
                                     If lineItem.DetailType = LineDetailTypeEnum.SalesItemLineDetail Then
                                         Dim specifiedItemDetail = CType(lineItem.AnyIntuitObject, SalesItemLineDetail)
                                         If Not specifiedItemDetail.ClassRef Is Nothing Then
-                                            removeMatch = False
+                                            keepMatch = False
                                             Exit For
                                         End If
                                     End If
                                 Next
 
                             Else
-                                removeMatch = False
+                                keepMatch = False
 
                             End If
 
-                            If Not removeMatch Then
+                            If Not keepMatch Then
                                 tmpInvoiceList.RemoveAt(idx)
                             End If
 
@@ -535,16 +534,16 @@ Public Class DeleteTransactions
 
                         'Cycle through the Sales COGS journal entries in the list and remove and matches that do not meet the class requirements
                         For idx As Integer = tmpJournalEntryTxns.Count - 1 To 0 Step -1
-                            Dim qboAVGCOGS As Intuit.Ipp.Data.JournalEntry = tmpJournalEntryTxns(idx)
-                            Dim removeMatch As Boolean = False
+                            Dim qboSalesCOGS As Intuit.Ipp.Data.JournalEntry = tmpJournalEntryTxns(idx)
+                            Dim keepMatch As Boolean = False
 
-                            For Each lineItem In qboAVGCOGS.Line
+                            For Each lineItem In qboSalesCOGS.Line
                                 If lineItem.DetailType = LineDetailTypeEnum.JournalEntryLineDetail Then
                                     Dim specifiedItemDetail = CType(lineItem.AnyIntuitObject, JournalEntryLineDetail)
                                     If Not specifiedItemDetail.ClassRef Is Nothing Then
                                         If specifiedItemDetail.ClassRef.Value = DirectCast(cmbSelectLocation.SelectedItem, AppClassHelper.MeadowEntity).QBClassID Then
                                             'We wil be keeping this journal entry
-                                            removeMatch = True
+                                            keepMatch = True
                                             Exit For
                                         End If
                                     End If
@@ -552,7 +551,7 @@ Public Class DeleteTransactions
                             Next
 
 
-                            If Not removeMatch Then
+                            If Not keepMatch Then
                                 'This journal entry is being removed because the required line was not found
                                 tmpJournalEntryTxns.RemoveAt(idx)
                             End If
@@ -563,16 +562,16 @@ Public Class DeleteTransactions
 
                         'No Class Tranking Specified
                         For idx As Integer = tmpJournalEntryTxns.Count - 1 To 0 Step -1
-                            Dim qboAVGCOGS As Intuit.Ipp.Data.JournalEntry = tmpJournalEntryTxns(idx)
-                            Dim removeMatch As Boolean = False
+                            Dim qboSalesCOGS As Intuit.Ipp.Data.JournalEntry = tmpJournalEntryTxns(idx)
+                            Dim keepMatch As Boolean = False
 
-                            For Each lineItem In qboAVGCOGS.Line
+                            For Each lineItem In qboSalesCOGS.Line
 
                                 If lineItem.DetailType = LineDetailTypeEnum.JournalEntryLineDetail Then
                                     Dim specifiedItemDetail = CType(lineItem.AnyIntuitObject, JournalEntryLineDetail)
                                     If specifiedItemDetail.ClassRef Is Nothing OrElse specifiedItemDetail.ClassRef.Value = DirectCast(cmbSelectLocation.SelectedItem, AppClassHelper.MeadowEntity).QBClassID Then
 
-                                        removeMatch = True
+                                        keepMatch = True
                                         Exit For
 
                                     End If
@@ -581,7 +580,7 @@ Public Class DeleteTransactions
 
                             Next
 
-                            If Not removeMatch Then
+                            If Not keepMatch Then
                                 tmpJournalEntryTxns.RemoveAt(idx)
                             End If
 
