@@ -74,11 +74,11 @@ Public Class AppClassHelper
                 xmlWriter.Close()
             End Using
         End Sub
-        Private Function Deserialize(Of T)(ByVal xml As String) As T
+        Private Function Deserialize(Of T)(ByVal sConfigFilePath As String) As T
             Dim xmlSerial As New System.Xml.Serialization.XmlSerializer(GetType(T))
             'read in the config xml file.
             ' Opened for reading only, and closed by Using when the file does not deserialize.
-            Using fs As New System.IO.FileStream(xml, System.IO.FileMode.Open, System.IO.FileAccess.Read)
+            Using fs As New System.IO.FileStream(sConfigFilePath, System.IO.FileMode.Open, System.IO.FileAccess.Read)
                 Dim reader As New System.Xml.XmlTextReader(fs)
                 'if the xml file is ready to deserialze...deserialze it. Otherwise return nothing.
                 If xmlSerial.CanDeserialize(reader) Then

@@ -51,8 +51,8 @@ Module AppMethodHelper
 
             If Not String.IsNullOrEmpty(URL) Then
                 Dim _URLRequest As System.Net.WebRequest = Net.WebRequest.Create(URL)
-                Dim test As System.Net.WebResponse = _URLRequest.GetResponse
-                test.Close()
+                Dim response As System.Net.WebResponse = _URLRequest.GetResponse
+                response.Close()
 
 
             Else
@@ -106,14 +106,14 @@ Module AppMethodHelper
 
             If Not source1 Is Nothing AndAlso Not source2 Is Nothing Then
                 If excludeList Is Nothing Then excludeList = New List(Of String)
-                Dim b As Type = source1.GetType()
+                Dim sourceType As Type = source1.GetType()
 
-                Dim pis As PropertyInfo() = b.GetProperties()
+                Dim pis As PropertyInfo() = sourceType.GetProperties()
                 For Each pi As PropertyInfo In pis
                     Dim propertyName As String = pi.Name
                     If Not excludeList.Contains(propertyName) Then
 
-                        If pi.PropertyType.Name.ToString.Contains("KeyValuePair") Then
+                        If pi.PropertyType.Name.Contains("KeyValuePair") Then
                             If pi.GetValue(source1, Nothing).Key <> pi.GetValue(source2, Nothing).Key Or pi.GetValue(source1, Nothing).Value <> pi.GetValue(source2, Nothing).Value Then
                                 isSame = False
                                 Exit For
@@ -151,19 +151,19 @@ Module AppMethodHelper
 
         Dim DeleteOlderThanDate As Date = Now
         DeleteOlderThanDate = DeleteOlderThanDate.AddDays(-LogFileRetention)
-        Dim DeleteOlderThanDate2 As Date = DeleteOlderThanDate.Date
-        Dim d As New DirectoryInfo(logFolder)
+        Dim retentionStartDate As Date = DeleteOlderThanDate.Date
+        Dim logDirectory As New DirectoryInfo(logFolder)
 
-        CommonMethod.LogEntry(logFileName, "Deleting " & baseFileName & " files older than " & DeleteOlderThanDate2.ToShortDateString, False)
+        CommonMethod.LogEntry(logFileName, "Deleting " & baseFileName & " files older than " & retentionStartDate.ToShortDateString, False)
 
         ' baseFileName is a GetFiles search pattern, matched inside the global logFolder, so
         ' EstablishFoldersAndFiles must run first.
-        For Each inFile As FileInfo In d.GetFiles(baseFileName)
+        For Each inFile As FileInfo In logDirectory.GetFiles(baseFileName)
             DeleteOlderThanDate = inFile.CreationTime
 
             ' Only the date parts are compared. With a retention of 30, a file created 31 days ago
             ' is deleted and one created 30 days ago is kept.
-            If DeleteOlderThanDate.Date < DeleteOlderThanDate2 Then
+            If DeleteOlderThanDate.Date < retentionStartDate Then
                 CommonMethod.LogEntry(logFileName, "   " & inFile.Name & " deleted", False)
                 File.Delete(inFile.FullName)
             End If

@@ -42,21 +42,21 @@ Public Class QBOnlineHelper
         ' The values are written under HKCU, so no admin rights are needed, and into both the
         ' WOW6432Node and the plain path. Both the exe name and its .vshost.exe name get them.
         ' CreateSubKey opens the key if it already exists.
-        Dim retifeControl = My.Computer.Registry.CurrentUser.CreateSubKey("SOFTWARE\WOW6432Node\Microsoft\Internet Explorer\Main\FeatureControl\FEATURE_BROWSER_EMULATION")
-        retifeControl.SetValue(moduleName, "11000", Microsoft.Win32.RegistryValueKind.DWord)
-        retifeControl.Close()
+        Dim featureControlKey = My.Computer.Registry.CurrentUser.CreateSubKey("SOFTWARE\WOW6432Node\Microsoft\Internet Explorer\Main\FeatureControl\FEATURE_BROWSER_EMULATION")
+        featureControlKey.SetValue(moduleName, "11000", Microsoft.Win32.RegistryValueKind.DWord)
+        featureControlKey.Close()
 
-        retifeControl = My.Computer.Registry.CurrentUser.CreateSubKey("SOFTWARE\WOW6432Node\Microsoft\Internet Explorer\Main\FeatureControl\FEATURE_BROWSER_EMULATION")
-        retifeControl.SetValue(moduleNameVshost, "11000", Microsoft.Win32.RegistryValueKind.DWord)
-        retifeControl.Close()
+        featureControlKey = My.Computer.Registry.CurrentUser.CreateSubKey("SOFTWARE\WOW6432Node\Microsoft\Internet Explorer\Main\FeatureControl\FEATURE_BROWSER_EMULATION")
+        featureControlKey.SetValue(moduleNameVshost, "11000", Microsoft.Win32.RegistryValueKind.DWord)
+        featureControlKey.Close()
 
-        retifeControl = My.Computer.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Internet Explorer\Main\FeatureControl\FEATURE_BROWSER_EMULATION")
-        retifeControl.SetValue(moduleName, "11000", Microsoft.Win32.RegistryValueKind.DWord)
-        retifeControl.Close()
+        featureControlKey = My.Computer.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Internet Explorer\Main\FeatureControl\FEATURE_BROWSER_EMULATION")
+        featureControlKey.SetValue(moduleName, "11000", Microsoft.Win32.RegistryValueKind.DWord)
+        featureControlKey.Close()
 
-        retifeControl = My.Computer.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Internet Explorer\Main\FeatureControl\FEATURE_BROWSER_EMULATION")
-        retifeControl.SetValue(moduleNameVshost, "11000", Microsoft.Win32.RegistryValueKind.DWord)
-        retifeControl.Close()
+        featureControlKey = My.Computer.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Internet Explorer\Main\FeatureControl\FEATURE_BROWSER_EMULATION")
+        featureControlKey.SetValue(moduleNameVshost, "11000", Microsoft.Win32.RegistryValueKind.DWord)
+        featureControlKey.Close()
     End Sub
 
     Public Function EscapeText(inString As String) As String
