@@ -69,7 +69,7 @@ Partial Public Class AppSettingsTree
                     End If
                     ' A time-only literal of midnight equals the default Date value, so a
                     ' never-set date shows defaultProcessDate instead.
-                    If oMeadowEntities.Single.ReceiptLastProcessed = # 12:00:00 AM # Then
+                    If oMeadowEntities.Single.ReceiptLastProcessed = Date.MinValue Then
                         dtReceiptLastProcessed.Value = defaultProcessDate
                     Else
                         dtReceiptLastProcessed.Value = oMeadowEntities.Single.ReceiptLastProcessed
@@ -77,7 +77,7 @@ Partial Public Class AppSettingsTree
                     ' Bill dates and options load only when bill processing is on. Otherwise those
                     ' controls keep what EmptyLists left.
                     If processingBills Then
-                        If oMeadowEntities.Single.BillLastProcessed = # 12:00:00 AM # Then
+                        If oMeadowEntities.Single.BillLastProcessed = Date.MinValue Then
                             dtBillLastProcessed.Value = defaultProcessDate
                         Else
                             dtBillLastProcessed.Value = oMeadowEntities.Single.BillLastProcessed
@@ -94,13 +94,13 @@ Partial Public Class AppSettingsTree
                         End If
                         lblVendorXref.Visible = cbBillUseVendorMap.Checked
                         dgvVendorXref.Visible = cbBillUseVendorMap.Checked
-                        If oMeadowEntities.Single.BillCreditLastProcessed = # 12:00:00 AM # Then
+                        If oMeadowEntities.Single.BillCreditLastProcessed = Date.MinValue Then
                             dtBillCreditLastProcessed.Value = defaultProcessDate
                         Else
                             dtBillCreditLastProcessed.Value = oMeadowEntities.Single.BillCreditLastProcessed
                         End If
                     End If
-                    If oMeadowEntities.Single.InvAdjustLastProcessed = # 12:00:00 AM # Then
+                    If oMeadowEntities.Single.InvAdjustLastProcessed = Date.MinValue Then
                         dtInvAdjustProcessed.Value = defaultProcessDate
                     Else
                         dtInvAdjustProcessed.Value = oMeadowEntities.Single.InvAdjustLastProcessed
@@ -141,7 +141,7 @@ Partial Public Class AppSettingsTree
                     End If
                     cmbGroupAdultMedicalBy.Visible = cbBreakoutAdultMedical.Checked
                     If processingCashDrop Then
-                        If oMeadowEntities.Single.DropLastProcessed = # 12:00:00 AM # Then
+                        If oMeadowEntities.Single.DropLastProcessed = Date.MinValue Then
                             dtDropLastProcessed.Value = defaultProcessDate
                         Else
                             dtDropLastProcessed.Value = oMeadowEntities.Single.DropLastProcessed
