@@ -83,7 +83,6 @@ Partial Public Class Main
                 Else
                     QBORealmID = ""
                 End If
-                Dim isConnected As Boolean = True
                 If String.IsNullOrEmpty(QBORealmID) Then
                     Me.lblQBFileStatus.ForeColor = Color.Red
                     Me.lblQBFileStatus.Text = "Not connected to QuickBooks"
