@@ -279,11 +279,10 @@ Public Class DeleteTransactions
                     lblStatus.Text = "Deleting Invoices and Payments..."
                     lblStatus.Refresh()
 
-                    ' The filter keeps the flag name as it stands: keepMatch True means the
-                    ' invoice stays in the list and is deleted, False means it is dropped and left
-                    ' untouched. With class tracking on, an invoice stays only if its header class
-                    ' (per-transaction mode) or any sales line class (per-line mode) equals the
-                    ' entity's class.
+                    ' In the filter, keepMatch True means the invoice stays in the list and is
+                    ' deleted, False means it is dropped and left untouched. With class tracking
+                    ' on, an invoice stays only if its header class (per-transaction mode) or any
+                    ' sales line class (per-line mode) equals the entity's class.
                     If classTrackingEnabled Then
                         'Cycle through the invoices in the list and remove and matches that do not meet the class requirements
                         For idx As Integer = tmpInvoiceList.Count - 1 To 0 Step -1
